@@ -6,7 +6,7 @@ Public MustInherit Class AnagBaseItemWithIntIDAndStrCode
     Protected ReadOnly _TableField_Codice As String
 
     Public Function ItemCodExist(Codice As String) As Boolean
-        Return Count(String.Format("{0} = '{1}'", _TableField_Codice, Codice.Trim.Replace("'", "''"))) = 0
+        Return Count(String.Format("{0} = '{1}'", _TableField_Codice, Codice.Trim.Replace("'", "''"))) > 0
     End Function
 
     Protected Function CheckUniqueItemCod(Codice As String, ItemID As Integer) As Boolean
