@@ -85,7 +85,7 @@ Partial Public Class PuntiVendita
     ''' Ritorna il codice del primo punto vendita non esterno, non disattivato
     ''' </summary>
     ''' <returns>Ritorna stringa vuota se non c'è un PV così definito</returns>
-    Public Function GetItemCode() As String
+    Public Overloads Function GetItemCode() As String
         ' When no store qualifies, -1 is passed on as the ID to look up.
         Return GetItemCode(GetItemID())
     End Function
