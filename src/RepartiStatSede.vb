@@ -123,7 +123,7 @@ Public Class RepartiStatSede
         Dim res As Integer = -1 ' errore
 
         ' cerca in tabellato
-        SQL = String.Format("SELECT {0} FROM {1} WHERE IDPV = {2} AND Codice = '{3}'", "IDRepStatSede", "RepartoStatSede", IDPV, Replace(Codice, "'", "''"))
+        SQL = String.Format("SELECT {0} FROM {1} WHERE Codice = '{2}'", "IDRepStatSede", "RepartoStatSede", Replace(Codice, "'", "''"))
         tmpObj = New MSSqlServer().ExecuteScalar(SQL, _DBConn)
         If Not tmpObj Is Nothing Then res = CInt(tmpObj)
 
