@@ -73,10 +73,9 @@ Public Class ContiCorrente
 	Public Sub UpdItem(ByRef Item As Anag.ContiCorrente.ContoCorrente)
 
 		Dim MyStoredProc As New Sydadex.DB.SqlServer.MSSqlServer.SqlDBStoredProc("uspUpdContoCorrente", "@TimeStampCol", Nothing)
-		MyStoredProc.ParamNames = {"@IDContoCorrente", "@Codice", "@Descrizione", "@IBAN", "@ABI", "@CAB", "@Conto", "@Nota", "@TimeStampCol", "@TimeStampCol"}
+		MyStoredProc.ParamNames = {"@IDContoCorrente", "@Codice", "@Descrizione", "@IBAN", "@ABI", "@CAB", "@Conto", "@Nota", "@OriginalTimeStampCol", "@TimeStampCol"}
 		MyStoredProc.ParamValues = {Item.ID, Item.Codice, Item.Descrizione, Item.IBAN, Item.ABI, Item.CAB, Item.Conto, Item.Nota, Item.TimeStamp, Nothing}
 		Call _MSSqlServer.ExecStoredProcedure(MyStoredProc, _DBConn, ReturnValueType.None, 360)
-		Item.ID = CType(MyStoredProc.IDFieldValue, Integer)
 		Item.TimeStamp = MyStoredProc.TimeStampFieldValue
 		Call [Shared].Log.WriteSPLog([Shared].Log.LevelType.Information, [Shared].Log.LoggerType.Tech, "ContiCorrente UpdItem", MyStoredProc.ParamNames, MyStoredProc.ParamValues, Nothing)
 

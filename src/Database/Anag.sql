@@ -14,12 +14,7 @@ CREATE TABLE Agente (
 )
 GO
 
-CREATE TABLE ClienteFatturazione (
-  IDClienteFatt int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-  IDAgente int NULL,
-  TimeStampCol rowversion NOT NULL
-)
-GO
+-- ClienteFatturazione is created in Anag.C2.sql (group C2).
 CREATE VIEW viewAgente AS
 SELECT A.IDAgente, A.Codice, A.Descrizione, A.Nota, A.TimeStampCol,
        (SELECT COUNT(*) FROM ClienteFatturazione C WHERE C.IDAgente = A.IDAgente) AS NumCliFatt
