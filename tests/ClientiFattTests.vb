@@ -8,6 +8,7 @@ Imports R = Sydadex.Base.Enumerati.ClientiFatt_CheckItemResult
 ''' The ClientiFatt job end to end (view fields, lookups by VAT number and fiscal code, the direct
 ''' single-column updates), its CheckItem rules, and the portal password kept encoded and out of the log.
 ''' </summary>
+<Collection("Log.FilePath")>
 Public Class ClientiFattTests
     Implements IClassFixture(Of StandInFixture)
 

@@ -3,6 +3,7 @@ Imports System.IO
 Imports Sydadex.Shared
 
 ''' <summary>The operators of the registers of a store, whose password is stored encoded and logged as ***.</summary>
+<Collection("Log.FilePath")>
 Public Class OperatoriRegCassaTests
     Implements IClassFixture(Of StandInFixture)
 
