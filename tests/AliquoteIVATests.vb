@@ -97,12 +97,7 @@ Public Class AliquoteIVATests
             Assert.Equal(0D, IVA.GetAliquotaDefault())
             Dim D = NewAliquota("D21", 21D)
             IVA.AddItem(D)
-            Using Conn As New SqlConnection(_DB.DBParams.ConnectionString)
-                Conn.Open()
-                Dim Cmd As New SqlCommand("UPDATE AliquotaIVA SET FLDefault = 1 WHERE IDAliquotaIVA = @ID", Conn)
-                Cmd.Parameters.AddWithValue("@ID", D.ID)
-                Cmd.ExecuteNonQuery()
-            End Using
+            _DB.Exec("UPDATE AliquotaIVA SET FLDefault = 1 WHERE IDAliquotaIVA = @P0", D.ID)
             Assert.Equal(D.ID, IVA.GetDefaultItemID())
             Assert.Equal(21D, IVA.GetAliquotaDefault())
 

@@ -20,17 +20,6 @@ Public Class CategorieTests
         Return C
     End Function
 
-    Private Sub Exec(SQL As String, ParamArray Values() As Object)
-        Using Conn As New SqlConnection(_DB.DBParams.ConnectionString)
-            Conn.Open()
-            Dim Cmd As New SqlCommand(SQL, Conn)
-            For i As Integer = 0 To Values.Length - 1
-                Cmd.Parameters.AddWithValue("@P" & i, Values(i))
-            Next
-            Cmd.ExecuteNonQuery()
-        End Using
-    End Sub
-
     <Fact>
     Public Sub KeepsCategories()
         Using Cat As New Categorie(_DB.DBParams)
@@ -97,11 +86,11 @@ Public Class CategorieTests
             Dim Arts = {(IDs(0), 50, Stato.Attivo), (IDs(1), 50, Stato.CessataProduzione), (IDs(2), 50, Stato.InAttesa),
                         (IDs(3), 51, Stato.Attivo), (IDs(4), 50, Stato.Attivo), (IDs(0), 50, Stato.Attivo)}
             For i As Integer = 0 To Arts.Length - 1
-                Exec("INSERT INTO Articolo (IDArt, IDCategoria, IDRepartoCassa, CodStato) VALUES (@P0, @P1, @P2, @P3)",
-                     100 + i, Arts(i).Item1, Arts(i).Item2, CShort(Arts(i).Item3))
+                _DB.Exec("INSERT INTO Articolo (IDArt, IDCategoria, IDRepartoCassa, CodStato) VALUES (@P0, @P1, @P2, @P3)",
+                         100 + i, Arts(i).Item1, Arts(i).Item2, CShort(Arts(i).Item3))
             Next
             For Each G In {(100, 1, 3D), (104, 1, 0D), (104, 2, 4.5D), (101, 1, 9D), (105, 2, 0D)}
-                Exec("INSERT INTO Articolo_PuntoVendita_Contatori (IDArt, IDPV, QtaGiacenza) VALUES (@P0, @P1, @P2)", G.Item1, G.Item2, G.Item3)
+                _DB.Exec("INSERT INTO Articolo_PuntoVendita_Contatori (IDArt, IDPV, QtaGiacenza) VALUES (@P0, @P1, @P2)", G.Item1, G.Item2, G.Item3)
             Next
             Dim Codes = Function(DT As DataTable) DT.Rows.Cast(Of DataRow).Select(Function(Row) Row("Codice").ToString).ToArray
 

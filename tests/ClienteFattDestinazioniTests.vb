@@ -42,13 +42,9 @@ Public Class ClienteFattDestinazioniTests
             Assert.Equal({"DS-A", "Magazzino DS-A", "02 123456", "Porta-1", "Via Roma 1 - 20100 Milano (MI)"},
                          {Read.Codice, Read.Descrizione, Read.Telefono, Read.PortaleB2B_Password, Read.IndirizzoCompleto})
             Assert.Equal({7, 1, 101}, {Read.IDClienteFatt, Read.IDNazione, Read.IDPV})
-            Using Conn As New SqlConnection(_DB.DBParams.ConnectionString()), Cmd As New SqlCommand("SELECT PortaleB2B_Password FROM ClienteFatturazione_Destinazioni WHERE IDClienteFattDest = @ID", Conn)
-                Cmd.Parameters.AddWithValue("@ID", A.ID)
-                Conn.Open()
-                Dim Stored = Cmd.ExecuteScalar().ToString
-                Assert.NotEmpty(Stored)
-                Assert.DoesNotContain("Porta-1", Stored)
-            End Using
+            Dim Stored = _DB.Exec("SELECT PortaleB2B_Password FROM ClienteFatturazione_Destinazioni WHERE IDClienteFattDest = @P0", A.ID).ToString
+            Assert.NotEmpty(Stored)
+            Assert.DoesNotContain("Porta-1", Stored)
 
             Assert.Equal(A.ID, Dest.GetItemIDByIDPV(101))
             Assert.Equal(-1, Dest.GetItemIDByIDPV(999))

@@ -18,16 +18,6 @@ Public Class ClientiFattTests
         _DB = DB
     End Sub
 
-    Private Function Scalar(SQL As String, ParamArray Values As Object()) As Object
-        Using Conn As New SqlConnection(_DB.DBParams.ConnectionString()), Cmd As New SqlCommand(SQL, Conn)
-            For i = 0 To Values.Length - 1
-                Cmd.Parameters.AddWithValue("@p" & i, Values(i))
-            Next
-            Conn.Open()
-            Return Cmd.ExecuteScalar()
-        End Using
-    End Function
-
     ''' <summary>A new Italian company that passes every e-invoicing check.</summary>
     Private Shared Function Valid(Codice As String) As ClientiFatt.ClienteFatt
         Dim C As New ClientiFatt.ClienteFatt
@@ -44,8 +34,8 @@ Public Class ClientiFattTests
 
     <Fact>
     Public Sub KeepsCustomers()
-        Scalar("INSERT INTO Nazione (Sigla, Descrizione) VALUES (@p0, @p1)", "IT", "Italia")
-        Dim IDIT = CInt(Scalar("SELECT IDNazione FROM Nazione WHERE Sigla = @p0", "IT"))
+        _DB.Exec("INSERT INTO Nazione (Sigla, Descrizione) VALUES (@P0, @P1)", "IT", "Italia")
+        Dim IDIT = CInt(_DB.Exec("SELECT IDNazione FROM Nazione WHERE Sigla = @P0", "IT"))
         Dim Cluster As New ClusterPrezzi.ClusterPrezzo
         Cluster.SetDefault() : Cluster.Codice = "CL-1" : Cluster.Descrizione = "Listino 1"
         Dim Agente As New Agenti.Agente
@@ -89,7 +79,7 @@ Public Class ClientiFattTests
             Cli.SetExportFlag(Rossi.ID)
             Cli.SetIDAssortimentoArt(Rossi.ID, 5)
             Cli.SetIDAgente(Rossi.ID, Agente.ID)
-            Assert.True(CBool(Scalar("SELECT FLEsportato FROM ClienteFatturazione WHERE IDClienteFatt = @p0", Rossi.ID)))
+            Assert.True(CBool(_DB.Exec("SELECT FLEsportato FROM ClienteFatturazione WHERE IDClienteFatt = @P0", Rossi.ID)))
             Dim Again = Cli.GetItem(Rossi.ID)
             Assert.Equal({5, Agente.ID}, {Again.IDAssortimentoArt, Again.IDAgente})
             Assert.Equal(1, Ag.GetItem(Agente.ID).NumCliFatt)
@@ -166,7 +156,7 @@ Public Class ClientiFattTests
                 Dim C = Valid("PW-1")
                 C.PortaleB2B_Password = "Segreta-1"
                 Cli.AddItem(C)
-                Dim Stored = Scalar("SELECT Portale_Password FROM ClienteFatturazione WHERE IDClienteFatt = @p0", C.ID).ToString
+                Dim Stored = _DB.Exec("SELECT Portale_Password FROM ClienteFatturazione WHERE IDClienteFatt = @P0", C.ID).ToString
                 Assert.NotEmpty(Stored)
                 Assert.DoesNotContain("Segreta", Stored)
                 Dim Read = Cli.GetItem(C.ID)

@@ -31,11 +31,7 @@ Public Class ClusterPrezziTests
             CP.AddItem(B)
             Assert.Equal(-1, CP.GetItemID())
 
-            Using Conn As New SqlConnection(_DB.DBParams.ConnectionString()), Cmd As New SqlCommand("UPDATE ClusterPrezzi SET FLDefault = 1 WHERE IDClusterPrezzi = @ID", Conn)
-                Cmd.Parameters.AddWithValue("@ID", B.ID)
-                Conn.Open()
-                Cmd.ExecuteNonQuery()
-            End Using
+            _DB.Exec("UPDATE ClusterPrezzi SET FLDefault = 1 WHERE IDClusterPrezzi = @P0", B.ID)
             Assert.Equal(B.ID, CP.GetItemID())
 
             Dim Read = CP.GetItem(B.ID)
@@ -66,15 +62,9 @@ Public Class PrioritaOrdiniTests
 
     <Fact>
     Public Sub InheritedCallsUseTheIntegerCode()
-        Using Conn As New SqlConnection(_DB.DBParams.ConnectionString()), Cmd As New SqlCommand("INSERT INTO PrioritaOrdini (Codice, Descrizione) VALUES (@Codice, @Descrizione)", Conn)
-            Conn.Open()
-            For Each Cod In {20, 10}
-                Cmd.Parameters.Clear()
-                Cmd.Parameters.AddWithValue("@Codice", Cod)
-                Cmd.Parameters.AddWithValue("@Descrizione", "Priorita " & Cod)
-                Cmd.ExecuteNonQuery()
-            Next
-        End Using
+        For Each Cod In {20, 10}
+            _DB.Exec("INSERT INTO PrioritaOrdini (Codice, Descrizione) VALUES (@P0, @P1)", Cod, "Priorita " & Cod)
+        Next
         Using PO As New PrioritaOrdini(_DB.DBParams)
             Dim ID = PO.GetItemID(20)
             Assert.True(ID > 0)

@@ -79,14 +79,7 @@ Public Class CircuitiCashlessTests
 
     <Fact>
     Public Sub InheritedCallsFindTheTable()
-        Using Conn As New SqlConnection(_DB.DBParams.ConnectionString())
-            Conn.Open()
-            Using Cmd As New SqlCommand("INSERT INTO CircuitoCashless (Codice, Descrizione) VALUES (@Codice, @Descrizione)", Conn)
-                Cmd.Parameters.AddWithValue("@Codice", "CIRC-APP")
-                Cmd.Parameters.AddWithValue("@Descrizione", "Pagamento da app")
-                Cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        _DB.Exec("INSERT INTO CircuitoCashless (Codice, Descrizione) VALUES (@P0, @P1)", "CIRC-APP", "Pagamento da app")
         Using Circuiti As New CircuitiCashless(_DB.DBParams)
             Dim ID = Circuiti.GetItemID("CIRC-APP")
             Assert.True(ID > 0)

@@ -24,10 +24,7 @@ Public Class FornPuntiVenditaTests
     End Function
 
     Private Function StoredPwd(ID As Long) As String
-        Using Conn As New SqlConnection(_DB.DBParams.ConnectionString)
-            Conn.Open()
-            Return New SqlCommand("SELECT Ordini_FTPUserPwd FROM Fornitore_PuntoVendita WHERE IDPVForn = " & ID, Conn).ExecuteScalar().ToString
-        End Using
+        Return _DB.Exec("SELECT Ordini_FTPUserPwd FROM Fornitore_PuntoVendita WHERE IDPVForn = @P0", ID).ToString
     End Function
 
     <Fact>

@@ -13,14 +13,6 @@ Public Class ImpExcelTests
         _DB = DB
     End Sub
 
-    Private Sub Sql(Text As String, ParamArray Values As Object())
-        Using Conn As New SqlConnection(_DB.DBParams.ConnectionString()), Cmd As New SqlCommand(Text, Conn)
-            For i = 0 To Values.Length - 1 : Cmd.Parameters.AddWithValue("@p" & i, Values(i)) : Next
-            Conn.Open()
-            Cmd.ExecuteNonQuery()
-        End Using
-    End Sub
-
     Private Shared Function NewTestata(Tipo As TipoAnag, Descrizione As String) As ImpExcelTestate.ImpExcelTestata
         Dim T As New ImpExcelTestate.ImpExcelTestata
         T.SetDefault()
@@ -120,7 +112,7 @@ Public Class ImpExcelTests
     <Fact>
     Public Sub ListsAnagInfo()
         For Each I In {(TipoAnag.ArtForn, "CodArt"), (TipoAnag.ArtForn, "Prezzo"), (TipoAnag.DocMag, "Qta")}
-            Sql("INSERT INTO ImpExcelAnagInfo (CodTipo, CodInfoAnagExcel, Descrizione) VALUES (@p0, @p1, @p2)", CShort(I.Item1), I.Item2, "Campo " & I.Item2)
+            _DB.Exec("INSERT INTO ImpExcelAnagInfo (CodTipo, CodInfoAnagExcel, Descrizione) VALUES (@P0, @P1, @P2)", CShort(I.Item1), I.Item2, "Campo " & I.Item2)
         Next
         Using Info As New ImpExcelAnagInfo(_DB.DBParams)
             Dim DT = Info.ItemList({"CodInfoAnagExcel", "Descrizione"}, "CodTipo = 1", "CodInfoAnagExcel DESC")

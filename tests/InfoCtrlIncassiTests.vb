@@ -77,7 +77,7 @@ Public Class InfoCtrlIncassiTests
             Assert.Equal(-1L, Aliquote.GetItem(2, 22D).IDInfoCtrlIncasso)
         End Using
 
-        Dim Circuito = CInt(RegCassaSql.Exec(_DB.DBParams, "INSERT INTO CircuitoCashless (Codice, Descrizione) VALUES (@p0, @p1); SELECT IDCircuitoCashless FROM CircuitoCashless WHERE Codice = @p0", "SAT", "Satispay"))
+        Dim Circuito = CInt(_DB.Exec("INSERT INTO CircuitoCashless (Codice, Descrizione) VALUES (@P0, @P1); SELECT IDCircuitoCashless FROM CircuitoCashless WHERE Codice = @P0", "SAT", "Satispay"))
         Using Circuiti As New InfoCtrlIncassi_CircuitiCashless(_DB.DBParams)
             Dim C As New InfoCtrlIncassi_CircuitiCashless.InfoCtrlIncasso_CircuitiCashless With {.IDInfoCtrlIncasso = 1, .IDCircuitoCassless = Circuito, .Importo = 30.25D, .Nota = "x"}
             Circuiti.AddItem(C)
@@ -88,7 +88,7 @@ Public Class InfoCtrlIncassiTests
             Assert.Equal(-1L, Circuiti.GetItem(1, Circuito + 1).IDInfoCtrlIncasso)
         End Using
 
-        RegCassaSql.Exec(_DB.DBParams, "INSERT INTO InfoCtrlIncasso_AliquotaIVAFattScontrino (IDInfoCtrlIncasso, Aliquota, Importo) VALUES (@p0, @p1, @p2)", 1L, 22D, 12.2D)
+        _DB.Exec("INSERT INTO InfoCtrlIncasso_AliquotaIVAFattScontrino (IDInfoCtrlIncasso, Aliquota, Importo) VALUES (@P0, @P1, @P2)", 1L, 22D, 12.2D)
         Using FattScontrino As New InfoCtrlIncassi_AliquotaIVAFattScontrino(_DB.DBParams)
             Dim DT = FattScontrino.ItemList(Filter:="IDInfoCtrlIncasso = 1")
             Assert.Equal(12.2D, CDec(DT.Rows.Find({1L, 22D})("Importo")))

@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports Sydadex.Base.Enumerati
 
 ''' <summary>
@@ -14,12 +13,7 @@ Public Class NazioniTests
     End Sub
 
     Private Sub AddNazione(Sigla As String, Descrizione As String)
-        Using Conn As New SqlConnection(_DB.DBParams.ConnectionString()), Cmd As New SqlCommand("INSERT INTO Nazione (Sigla, Descrizione) VALUES (@Sigla, @Descrizione)", Conn)
-            Cmd.Parameters.AddWithValue("@Sigla", Sigla)
-            Cmd.Parameters.AddWithValue("@Descrizione", Descrizione)
-            Conn.Open()
-            Cmd.ExecuteNonQuery()
-        End Using
+        _DB.Exec("INSERT INTO Nazione (Sigla, Descrizione) VALUES (@P0, @P1)", Sigla, Descrizione)
     End Sub
 
     <Fact>

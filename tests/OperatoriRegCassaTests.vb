@@ -22,7 +22,7 @@ Public Class OperatoriRegCassaTests
 
     <Fact>
     Public Sub KeepsOperators()
-        Dim PV = RegCassaSql.AddStore(_DB.DBParams, "E-OPV1")
+        Dim PV = CInt(_DB.Exec("INSERT INTO PuntoVendita (Codice, IDClusterPrezzi) VALUES (@P0, @P1); SELECT IDPV FROM PuntoVendita WHERE Codice = @P0", "E-OPV1", -1))
         Dim LogFile = Path.GetTempFileName()
         Using Ops As New OperatoriRegCassa(_DB.DBParams)
             Dim Mario = NewOp(PV, "001", "s3greta", "Mario"), Anna = NewOp(PV, "002", "", "Anna")
@@ -38,7 +38,7 @@ Public Class OperatoriRegCassaTests
                 Log.FilePath = Nothing
             End Try
 
-            Dim Stored = RegCassaSql.Exec(_DB.DBParams, "SELECT Password FROM RegistratoreCassa_Operatore WHERE IDOperatoreRegCassa = @p0", Mario.ID).ToString
+            Dim Stored = _DB.Exec("SELECT Password FROM RegistratoreCassa_Operatore WHERE IDOperatoreRegCassa = @P0", Mario.ID).ToString
             Assert.NotEqual("nuova", Stored)
             Dim Lines = File.ReadAllLines(LogFile).Where(Function(L) L.Contains("OperatoriRegCassa")).ToArray
             Assert.Equal(2, Lines.Count(Function(L) L.Contains("@Password='***'") AndAlso L.Contains("'Mario'")))
@@ -71,7 +71,7 @@ Public Class OperatoriRegCassaTests
 
     <Fact>
     Public Sub MakeItemAndStaleTimeStamp()
-        Dim PV = RegCassaSql.AddStore(_DB.DBParams, "E-OPV2")
+        Dim PV = CInt(_DB.Exec("INSERT INTO PuntoVendita (Codice, IDClusterPrezzi) VALUES (@P0, @P1); SELECT IDPV FROM PuntoVendita WHERE Codice = @P0", "E-OPV2", -1))
         Using Ops As New OperatoriRegCassa(_DB.DBParams)
             Assert.Equal(-1, Ops.GetItemID("ABCDEFGHIJKL", PV))
             Dim ID = Ops.GetItemID("ABCDEFGHIJKL", "E-OPV2", True)

@@ -14,15 +14,6 @@ Public Class ProduzioneTests
         _DB = DB
     End Sub
 
-    ''' <summary>Runs a parameterized statement (@p0, @p1, ...) and returns its first value.</summary>
-    Private Function Sql(Text As String, ParamArray Values As Object()) As Object
-        Using Conn As New SqlConnection(_DB.DBParams.ConnectionString()), Cmd As New SqlCommand(Text, Conn)
-            For i = 0 To Values.Length - 1 : Cmd.Parameters.AddWithValue("@p" & i, Values(i)) : Next
-            Conn.Open()
-            Return Cmd.ExecuteScalar()
-        End Using
-    End Function
-
     Private Shared Function NewMag(IDPV As Integer, Codice As String, Descrizione As String) As MagazziniProd.MagazzinoProd
         Dim M As New MagazziniProd.MagazzinoProd
         M.SetDefault()
@@ -166,10 +157,10 @@ Public Class ProduzioneTests
             Next
         End Using
         For Each A In {(501, IDs(0)), (501, IDs(1)), (502, IDs(2))}
-            Sql("INSERT INTO AssortimentoCompMagProd (IDMagProd, IDCompDistintaBase) VALUES (@p0, @p1)", A.Item1, A.Item2)
+            _DB.Exec("INSERT INTO AssortimentoCompMagProd (IDMagProd, IDCompDistintaBase) VALUES (@P0, @P1)", A.Item1, A.Item2)
         Next
-        Const Diff As String = "SELECT QtaDiffInv FROM CompMagProdDiffInv WHERE IDCompDistintaBase = @p0 AND IDMagProd = @p1 AND Data = @p2"
-        Const DiffCount As String = "SELECT COUNT(*) FROM CompMagProdDiffInv WHERE IDMagProd = @p0"
+        Const Diff As String = "SELECT QtaDiffInv FROM CompMagProdDiffInv WHERE IDCompDistintaBase = @P0 AND IDMagProd = @P1 AND Data = @P2"
+        Const DiffCount As String = "SELECT COUNT(*) FROM CompMagProdDiffInv WHERE IDMagProd = @P0"
         Dim Day As New Date(2024, 3, 31)
 
         Using Assort As New AssortimentoComponentiMagProd(_DB.DBParams)
@@ -180,13 +171,13 @@ Public Class ProduzioneTests
             Assert.Equal(0, Assort.ItemList(999).Rows.Count)
 
             Assort.SaveDiffInv(IDs(0), 501, 4, Day, 3.5D)
-            Assert.Equal(3.5D, CDec(Sql(Diff, IDs(0), 501, Day)))
+            Assert.Equal(3.5D, CDec(_DB.Exec(Diff, IDs(0), 501, Day)))
             Assort.SaveDiffInv(IDs(0), 501, 4, Day, -1.25D)
-            Assert.Equal(-1.25D, CDec(Sql(Diff, IDs(0), 501, Day)))
-            Assert.Equal(1, CInt(Sql(DiffCount, 501)))
+            Assert.Equal(-1.25D, CDec(_DB.Exec(Diff, IDs(0), 501, Day)))
+            Assert.Equal(1, CInt(_DB.Exec(DiffCount, 501)))
 
             Assort.SaveDiffInv(IDs(2), 502, 4, Day, 0D)
-            Assert.Equal(0, CInt(Sql(DiffCount, 502)))
+            Assert.Equal(0, CInt(_DB.Exec(DiffCount, 502)))
         End Using
     End Sub
 

@@ -20,13 +20,8 @@ Public Class PuntiVenditaTests
 
     ''' <summary>Adds a country (the library only reads Nazione) and returns its ID.</summary>
     Friend Shared Function AddNazione(DB As StandInFixture, Sigla As String) As Integer
-        Using Conn As New SqlConnection(DB.DBParams.ConnectionString)
-            Conn.Open()
-            Dim Cmd As New SqlCommand("INSERT INTO Nazione (Sigla, Descrizione) VALUES (@S, @S)", Conn)
-            Cmd.Parameters.AddWithValue("@S", Sigla)
-            Cmd.ExecuteNonQuery()
-            Return CInt(New SqlCommand("SELECT IDNazione FROM Nazione WHERE Sigla = '" & Sigla & "'", Conn).ExecuteScalar())
-        End Using
+        DB.Exec("INSERT INTO Nazione (Sigla, Descrizione) VALUES (@P0, @P0)", Sigla)
+        Return CInt(DB.Exec("SELECT IDNazione FROM Nazione WHERE Sigla = @P0", Sigla))
     End Function
 
     <Fact>
@@ -168,13 +163,7 @@ Public Class PuntiVenditaFirstStoreTests
             Esterno.MagEsterno = True
             PVs.AddItem(Esterno)
             PVs.AddItem(Chiuso)
-            Using Conn As New SqlConnection(_DB.DBParams.ConnectionString)
-                Conn.Open()
-                Dim Cmd As New SqlCommand("UPDATE PuntoVendita SET DataDisattivazione = @D WHERE IDPV = @ID", Conn)
-                Cmd.Parameters.AddWithValue("@D", #2020-01-01#)
-                Cmd.Parameters.AddWithValue("@ID", Chiuso.ID)
-                Cmd.ExecuteNonQuery()
-            End Using
+            _DB.Exec("UPDATE PuntoVendita SET DataDisattivazione = @P0 WHERE IDPV = @P1", #2020-01-01#, Chiuso.ID)
             Assert.Equal(-1, PVs.GetItemID())
             PVs.AddItem(Aperto)
             Assert.Equal(Aperto.ID, PVs.GetItemID())

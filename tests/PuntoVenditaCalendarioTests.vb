@@ -9,7 +9,7 @@ Public Class PuntoVenditaCalendarioTests
     End Sub
 
     Private Sub AddDay(IDPV As Integer, Data As Date, Optional Importato As Boolean = False)
-        RegCassaSql.Exec(_DB.DBParams, "INSERT INTO PuntoVendita_Calendario (IDPV, Data, FLDCImportato) VALUES (@p0, @p1, @p2)", IDPV, Data, Importato)
+        _DB.Exec("INSERT INTO PuntoVendita_Calendario (IDPV, Data, FLDCImportato) VALUES (@P0, @P1, @P2)", IDPV, Data, Importato)
     End Sub
 
     Private Shared Function Years(DT As DataTable) As Integer()

@@ -1,26 +1,5 @@
 Imports System.Data.SqlClient
 
-''' <summary>
-''' Rows that no call of the library writes (stores, cashless circuits, calendar days), put in with
-''' parameters for the tests of the cash register classes.
-''' </summary>
-Friend NotInheritable Class RegCassaSql
-    Shared Function Exec(DB As MSSqlServer.DBParams, SQL As String, ParamArray Values As Object()) As Object
-        Using Conn As New SqlConnection(DB.ConnectionString), Cmd As New SqlCommand(SQL, Conn)
-            For i = 0 To Values.Length - 1
-                Cmd.Parameters.AddWithValue("@p" & i, Values(i))
-            Next
-            Conn.Open()
-            Return Cmd.ExecuteScalar()
-        End Using
-    End Function
-
-    Shared Function AddStore(DB As MSSqlServer.DBParams, Codice As String, Optional IDClusterPrezzi As Integer = -1) As Integer
-        Exec(DB, "INSERT INTO PuntoVendita (Codice, IDClusterPrezzi) VALUES (@p0, @p1)", Codice, IDClusterPrezzi)
-        Return CInt(Exec(DB, "SELECT IDPV FROM PuntoVendita WHERE Codice = @p0", Codice))
-    End Function
-End Class
-
 ''' <summary>The cash registers of each store: a code is unique within its store only.</summary>
 Public Class RegsCassaTests
     Implements IClassFixture(Of StandInFixture)
@@ -31,6 +10,11 @@ Public Class RegsCassaTests
         _DB = DB
     End Sub
 
+    Private Function AddStore(Codice As String, Optional IDClusterPrezzi As Integer = -1) As Integer
+        _DB.Exec("INSERT INTO PuntoVendita (Codice, IDClusterPrezzi) VALUES (@P0, @P1)", Codice, IDClusterPrezzi)
+        Return CInt(_DB.Exec("SELECT IDPV FROM PuntoVendita WHERE Codice = @P0", Codice))
+    End Function
+
     Private Shared Function NewReg(IDPV As Integer, Codice As String, Descrizione As String) As RegsCassa.RegCassa
         Dim R As New RegsCassa.RegCassa
         R.SetDefault()
@@ -40,7 +24,7 @@ Public Class RegsCassaTests
 
     <Fact>
     Public Sub KeepsRegisters()
-        Dim PV1 = RegCassaSql.AddStore(_DB.DBParams, "E-PV1", 7), PV2 = RegCassaSql.AddStore(_DB.DBParams, "E-PV2", 8)
+        Dim PV1 = AddStore("E-PV1", 7), PV2 = AddStore("E-PV2", 8)
         Using Regs As New RegsCassa(_DB.DBParams)
             Dim Banco = NewReg(PV1, "01", "Cassa banco"), Altra = NewReg(PV2, "01", "Cassa")
             Banco.CodModelloPrinter = RegsCassa.ModelloPrinter.CustomTike
@@ -78,7 +62,7 @@ Public Class RegsCassaTests
 
     <Fact>
     Public Sub LookupsMakeItemAndStaleTimeStamp()
-        Dim PV = RegCassaSql.AddStore(_DB.DBParams, "E-PV3")
+        Dim PV = AddStore("E-PV3")
         Using Regs As New RegsCassa(_DB.DBParams)
             Assert.Equal(-1, Regs.GetItemID("09", PV))
             Assert.Equal(-1, Regs.GetItemID("09", "E-NOPV"))

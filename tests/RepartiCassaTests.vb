@@ -19,16 +19,6 @@ Public Class RepartiCassaTests
         Return R
     End Function
 
-    Private Sub Exec(SQL As String, ID As Integer, Value As Object)
-        Using Conn As New SqlConnection(_DB.DBParams.ConnectionString)
-            Conn.Open()
-            Dim Cmd As New SqlCommand(SQL, Conn)
-            Cmd.Parameters.AddWithValue("@ID", ID)
-            Cmd.Parameters.AddWithValue("@V", Value)
-            Cmd.ExecuteNonQuery()
-        End Using
-    End Sub
-
     <Fact>
     Public Sub KeepsCashDepartments()
         Using Rep As New RepartiCassa(_DB.DBParams)
@@ -70,7 +60,7 @@ Public Class RepartiCassaTests
             Dim A = NewReparto(201)
             Rep.AddItem(A)
             Assert.Equal(String.Empty, Rep.GetItemCodiceCassa(A.ID))
-            Exec("UPDATE RepartiCassa SET CodiceCassa = @V WHERE IDRepartoCassa = @ID", A.ID, " R5 ")
+            _DB.Exec("UPDATE RepartiCassa SET CodiceCassa = @P0 WHERE IDRepartoCassa = @P1", " R5 ", A.ID)
             Assert.Equal("R5", Rep.GetItemCodiceCassa(A.ID))
             Assert.Equal(String.Empty, Rep.GetItemCodiceCassa(-5))
             Assert.Equal(-1, Rep.GetItemIDBancoBilancia(A.ID))
@@ -82,7 +72,7 @@ Public Class RepartiCassaTests
             Assert.Equal(Made, Rep.GetItemID(209, True))
 
             Assert.Equal(-1, Rep.GetDefaultItemID())
-            Exec("UPDATE RepartiCassa SET FLDefault = @V WHERE IDRepartoCassa = @ID", Made, True)
+            _DB.Exec("UPDATE RepartiCassa SET FLDefault = @P0 WHERE IDRepartoCassa = @P1", True, Made)
             Assert.Equal(Made, Rep.GetDefaultItemID())
 
             Dim Tab = Rep.GetItemID_Tabacchi()

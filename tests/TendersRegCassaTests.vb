@@ -28,7 +28,7 @@ Public Class TendersRegCassaTests
 
     <Fact>
     Public Sub KeepsTenders()
-        Dim PV = RegCassaSql.AddStore(_DB.DBParams, "E-TPV1")
+        Dim PV = CInt(_DB.Exec("INSERT INTO PuntoVendita (Codice, IDClusterPrezzi) VALUES (@P0, @P1); SELECT IDPV FROM PuntoVendita WHERE Codice = @P0", "E-TPV1", -1))
         Using Tenders As New TendersRegCassa(_DB.DBParams)
             Dim Contanti = NewTender(PV, "01", "CONTANTI", True), Carta = NewTender(PV, "02", "CARTA")
             Carta.Nota = "circuito"
@@ -56,7 +56,7 @@ Public Class TendersRegCassaTests
 
     <Fact>
     Public Sub MakeItemAndStaleTimeStamp()
-        Dim PV = RegCassaSql.AddStore(_DB.DBParams, "E-TPV2")
+        Dim PV = CInt(_DB.Exec("INSERT INTO PuntoVendita (Codice, IDClusterPrezzi) VALUES (@P0, @P1); SELECT IDPV FROM PuntoVendita WHERE Codice = @P0", "E-TPV2", -1))
         Using Tenders As New TendersRegCassa(_DB.DBParams)
             Dim ByDescr = Tenders.GetItemID(" buoni pasto ", PV, True)
             Assert.Equal({"", "BUONI PASTO"}, Cols(Tenders, ByDescr, "Codice", "Descrizione"))

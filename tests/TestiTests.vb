@@ -13,20 +13,12 @@ Public Class TestiTests
         _DB = DB
     End Sub
 
-    Private Sub Sql(Text As String, ParamArray Values As Object())
-        Using Conn As New SqlConnection(_DB.DBParams.ConnectionString()), Cmd As New SqlCommand(Text, Conn)
-            For i = 0 To Values.Length - 1 : Cmd.Parameters.AddWithValue("@p" & i, Values(i)) : Next
-            Conn.Open()
-            Cmd.ExecuteNonQuery()
-        End Using
-    End Sub
-
     Private Sub AddText(L As Lingua, Codice As Long, Testo As String)
-        Sql("INSERT INTO LocStrings (CodLingua, Codice, Testo) VALUES (@p0, @p1, @p2)", CShort(L), Codice, Testo)
+        _DB.Exec("INSERT INTO LocStrings (CodLingua, Codice, Testo) VALUES (@P0, @P1, @P2)", CShort(L), Codice, Testo)
     End Sub
 
     Private Sub AddInfo(L As Lingua, CodTipo As Short, Codice As Short, Descrizione As String)
-        Sql("INSERT INTO InfoComuni (CodLingua, CodTipo, Codice, Descrizione) VALUES (@p0, @p1, @p2, @p3)", CShort(L), CodTipo, Codice, Descrizione)
+        _DB.Exec("INSERT INTO InfoComuni (CodLingua, CodTipo, Codice, Descrizione) VALUES (@P0, @P1, @P2, @P3)", CShort(L), CodTipo, Codice, Descrizione)
     End Sub
 
     <Fact>
@@ -68,7 +60,7 @@ Public Class TestiTests
             Assert.Equal("One", En.GetOnMemoryItemDescr(1, 1))
             Assert.Equal(String.Empty, It.GetOnMemoryItemDescr(2, 2))
 
-            Sql("UPDATE InfoComuni SET Descrizione = @p0 WHERE CodLingua = @p1 AND CodTipo = 1 AND Codice = 2", "Due nuovo", CShort(Lingua.ITALIANO))
+            _DB.Exec("UPDATE InfoComuni SET Descrizione = @P0 WHERE CodLingua = @P1 AND CodTipo = 1 AND Codice = 2", "Due nuovo", CShort(Lingua.ITALIANO))
             Assert.Equal("Due nuovo", It.GetItemDescr(1, 2))
             Assert.Equal("Due", It.GetOnMemoryItemDescr(1, 2))
             Assert.Equal("One", En.GetItemDescr(1, 1))

@@ -1,5 +1,3 @@
-Imports System.Data.SqlClient
-
 ''' <summary>
 ''' The UnitaMisura job: units of measure are written by another part of the back office, so the
 ''' test inserts them with a parameterized command and reads them back through the class.
@@ -14,25 +12,11 @@ Public Class UnitaMisuraTests
     End Sub
 
     Private Function InsertUnit(Codice As String, Sigla As String, Coef As Decimal, Imballo As Boolean, Predefinito As Boolean) As Integer
-        Using Conn As New SqlConnection(_DB.DBParams.ConnectionString())
-            Conn.Open()
-            Using Cmd As New SqlCommand("INSERT INTO UnitaMisura (Codice, Descrizione, Sigla, SiglaUMRif, CoefConvUMRif, FLImballo, " &
-                                        "FLUMVendCorpo, FLUMVendPeso, FLUMVendLun, FLUMVendVol, FLDefault) " &
-                                        "VALUES (@Codice, @Descrizione, @Sigla, @Rif, @Coef, @Imballo, 0, 1, 0, 0, @Default)", Conn)
-                Cmd.Parameters.AddWithValue("@Codice", Codice)
-                Cmd.Parameters.AddWithValue("@Descrizione", "Unita " & Codice)
-                Cmd.Parameters.AddWithValue("@Sigla", Sigla)
-                Cmd.Parameters.AddWithValue("@Rif", "PZ")
-                Cmd.Parameters.AddWithValue("@Coef", Coef)
-                Cmd.Parameters.AddWithValue("@Imballo", Imballo)
-                Cmd.Parameters.AddWithValue("@Default", Predefinito)
-                Cmd.ExecuteNonQuery()
-            End Using
-            Using Cmd As New SqlCommand("SELECT IDUnitaMisura FROM UnitaMisura WHERE Codice = @Codice", Conn)
-                Cmd.Parameters.AddWithValue("@Codice", Codice)
-                Return CInt(Cmd.ExecuteScalar())
-            End Using
-        End Using
+        _DB.Exec("INSERT INTO UnitaMisura (Codice, Descrizione, Sigla, SiglaUMRif, CoefConvUMRif, FLImballo, " &
+                 "FLUMVendCorpo, FLUMVendPeso, FLUMVendLun, FLUMVendVol, FLDefault) " &
+                 "VALUES (@P0, @P1, @P2, @P3, @P4, @P5, 0, 1, 0, 0, @P6)",
+                 Codice, "Unita " & Codice, Sigla, "PZ", Coef, Imballo, Predefinito)
+        Return CInt(_DB.Exec("SELECT IDUnitaMisura FROM UnitaMisura WHERE Codice = @P0", Codice))
     End Function
 
     <Fact>
