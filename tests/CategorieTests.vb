@@ -74,6 +74,16 @@ Public Class CategorieTests
         End Using
     End Sub
 
+    ''' <summary>Codes compare as SQL Server compares text: a code stored with a trailing blank is found by the trimmed lookup.</summary>
+    <Fact>
+    Public Sub CodesCompareIgnoringTrailingBlanks()
+        Using Cat As New Categorie(_DB.DBParams)
+            Dim Gas = Cat.GetItemID("GAS ", True)
+            Assert.Equal(Gas, Cat.GetItemID("GAS ", True))
+            Assert.Equal(Gas, Cat.GetItemID("gas", False))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ListsCategoriesOfADepartment()
         Using Cat As New Categorie(_DB.DBParams)

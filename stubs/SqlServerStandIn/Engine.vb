@@ -52,6 +52,8 @@ Friend Class Engine
         Conn = New SqliteConnection("Pooling=False;Data Source=" & If(databaseFile, ":memory:"))
         Conn.Open()
         Conn.CreateFunction(Of Byte())("standin_rowversion", AddressOf NextRowVersion, False)
+        ' SQL Server's default collation: case and trailing blanks ignored.
+        Conn.CreateCollation("SQLSERVER_CI", Function(x, y) String.CompareOrdinal(x.TrimEnd(" "c).ToLowerInvariant(), y.TrimEnd(" "c).ToLowerInvariant()))
         If databaseFile IsNot Nothing Then Run("PRAGMA journal_mode=WAL; PRAGMA synchronous=NORMAL;")
     End Sub
 
@@ -158,7 +160,7 @@ Friend Class Engine
                 defs.Add($"[{col}] BLOB")
             Else
                 Dim text = {"nvarchar", "varchar", "nchar", "char", "text", "ntext"}.Contains(b)
-                defs.Add($"[{col}] {decl.Replace("(max)", "")}{If(text, " COLLATE NOCASE", "")}{If(notNull, " NOT NULL", "")}{If(isPk, " PRIMARY KEY", "")}{If(dflt Is Nothing, "", " DEFAULT (" & dflt & ")")}")
+                defs.Add($"[{col}] {decl.Replace("(max)", "")}{If(text, " COLLATE SQLSERVER_CI", "")}{If(notNull, " NOT NULL", "")}{If(isPk, " PRIMARY KEY", "")}{If(dflt Is Nothing, "", " DEFAULT (" & dflt & ")")}")
             End If
         Next
         If pk IsNot Nothing AndAlso Not hasIdentity Then defs.Add(pk)

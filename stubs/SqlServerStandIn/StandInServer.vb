@@ -44,7 +44,7 @@ Public Class StandInServer
                                     End Sub) With {.IsBackground = True}
                 t.Start()
             Loop
-        Catch ex As Exception When TypeOf ex Is SocketException OrElse TypeOf ex Is ObjectDisposedException
+        Catch ex As Exception When TypeOf ex Is SocketException OrElse TypeOf ex Is InvalidOperationException   ' also ObjectDisposedException
             ' stopped
         End Try
     End Sub
