@@ -51,8 +51,7 @@ Partial Public Class AliquoteIVA
         Dim SQLQuery As String, SqlDataReader As SqlDataReader
         Dim AliquotaIVA As AliquotaIVA
 
-        ' Reads the table directly rather than a view. Nota is not read, so it stays String.Empty
-        ' in the result.
+        ' Reads the table directly rather than a view.
         SQLQuery = String.Format("SELECT * FROM {0} WHERE IDAliquotaIVA = {1}", "AliquotaIVA", IDAliquotaIVA)
         SqlDataReader = _MSSqlServer.ExecuteReader(SQLQuery, _DBConn, CommandBehavior.SingleResult)
         AliquotaIVA = New AliquotaIVA
@@ -64,6 +63,7 @@ Partial Public Class AliquoteIVA
             AliquotaIVA.Aliquota = SqlDataReader.Item("Aliquota")
             AliquotaIVA.FatturaPA_CodNatura = SqlDataReader.Item("FatturaPA_CodNatura")
             AliquotaIVA.FatturaPA_RifNormativo = SqlDataReader.Item("FatturaPA_RifNormativo").ToString
+            AliquotaIVA.Nota = SqlDataReader.Item("Nota").ToString
             AliquotaIVA.TimeStamp = SqlDataReader.Item("TimeStampCol")
         End If
         SqlDataReader.Close()
@@ -135,9 +135,9 @@ Partial Public Class AliquoteIVA
         Dim SqlQuery As String, Obj As Object
         Dim AliquotaIVA As AliquotaIVA
 
-        ' Only rows without a nature code are considered, and the first code in sort order is
-        ' returned.
-        SqlQuery = String.Format("SELECT TOP 1 {0} FROM {1} WHERE {2} = {3} AND {4} = 0 ORDER BY {5}",
+        ' Only rows with a code and without a nature code are considered, and the first code in
+        ' sort order is returned. A rate with no such row is added with its rate as its code.
+        SqlQuery = String.Format("SELECT TOP 1 {0} FROM {1} WHERE {2} = {3} AND {4} = 0 AND {0} <> '' ORDER BY {5}",
                                 "Codice", "AliquotaIVA", "Aliquota", Aliquota.ToString(Globalization.CultureInfo.InvariantCulture),
                                 "FatturaPA_CodNatura", "Codice")
         Obj = _MSSqlServer.ExecuteScalar(SqlQuery, _DBConn)
@@ -146,6 +146,7 @@ Partial Public Class AliquoteIVA
             AliquotaIVA = New AliquotaIVA
             AliquotaIVA.SetDefault()
             AliquotaIVA.FatturaPA_CodNatura = 0
+            AliquotaIVA.Codice = Aliquota.ToString(Globalization.CultureInfo.InvariantCulture)
             ' Decimal keeps its scale: 10D gives "I.V.A. 10%", while 22.50D gives "I.V.A. 22.50%".
             AliquotaIVA.Descrizione = "I.V.A. " & Aliquota.ToString(Globalization.CultureInfo.InvariantCulture) & "%"
             AliquotaIVA.Aliquota = Aliquota

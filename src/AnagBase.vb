@@ -75,8 +75,8 @@ Public MustInherit Class AnagBase
                 If _DBConn IsNot Nothing Then
                     If _DBConn.State = ConnectionState.Open Then
                         _DBConn.Close()
-                        _DBConn.Dispose()
                     End If
+                    _DBConn.Dispose()
                 End If
             End If
         End If

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 Public MustInherit Class AnagBaseItemWithInt64IDAndIntCode
-    Inherits AnagBaseItemWithIntID
+    Inherits AnagBaseItemWithInt64ID
 
     Protected ReadOnly _TableField_Codice As String
 

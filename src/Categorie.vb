@@ -171,7 +171,7 @@ Public Class Categorie
       If MakeItem Then
         Dim Item As Categoria
         Item.SetDefault()
-        Item.Codice = Codice.ToString
+        Item.Codice = Codice.Trim
         Item.Descrizione = If(String.IsNullOrEmpty(Descrizione), String.Format("Categoria {0}", Codice), Descrizione)
         AddItem(Item)
         retVal = Item.ID
@@ -200,7 +200,7 @@ Public Class Categorie
     If retVal = -1 Then
       Dim Item As Categoria
       Item.SetDefault()
-      Item.Descrizione = Descrizione
+      Item.Descrizione = Descrizione.Trim
       AddItem(Item)
       retVal = Item.ID
     End If

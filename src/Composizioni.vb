@@ -75,7 +75,7 @@ Public Class Composizioni
         If MakeItem Then
           Dim Composizione As New Composizione
           Composizione.SetDefault()
-          Composizione.Codice = Codice.ToString
+          Composizione.Codice = Codice.Trim
           ' Generated description, for example code X1 gives "Composizione X1".
           Composizione.Descrizione = "Composizione " + Codice
           AddItem(Composizione)

@@ -216,88 +216,91 @@ Public Class Fornitori : Inherits AnagBaseItemWithIntIDAndStrCode
     Dim Reader As SqlDataReader = _MSSqlServer.ExecuteReader(query, _DBConn, CommandBehavior.SingleResult, 360)
     Dim Item As New Fornitore
     Item.SetDefault()
-    If Reader.Read Then
-      With Item
-        .ID = CType(Reader("IDFornitore"), Integer)
-        .CodPriorita = CType(Reader("CodPriorita"), Byte)
-        .Descrizione = Reader("Descrizione").ToString
-        .RagioneSociale = Reader("RagioneSociale").ToString
-        .Codice = Reader("Codice").ToString
-        .Indirizzo = Reader("Indirizzo").ToString
-        .Citta = Reader("Citta").ToString
-        .CAP = Reader("CAP").ToString
-        .Provincia = Reader("Provincia").ToString
-        .IndirizzoMail = Reader("IndirizzoMail").ToString
-        .Telefono1 = Reader("Telefono1").ToString
-        .Telefono2 = Reader("Telefono2").ToString
-        .PartitaIVA = Reader("PartitaIVA").ToString
-        .CodiceFiscale = Reader("CodiceFiscale").ToString
-        ' The column value goes through Short before the enum cast. Numbers not defined in the
-        ' enum are kept as they are, without error.
-        .CodTipoFileAnag = CType(CShort(Reader("CodTipoFileAnag")), Enumerati.Fornitore_TipoFileAnagArt)
-        .CodTipoFileDoc = CType(CShort(Reader("CodTipoFileDoc")), Enumerati.Fornitore_TipoFileDoc)
-        .CodTipoFileOrdini = CType(CShort(Reader("CodTipoFileOrdini")), Enumerati.Fornitore_TipoFileOrdini)
-        .PathFileAnag = Reader("PathFileAnag").ToString
-        .PathFileDoc = Reader("PathFileDoc").ToString
-        .PathFileOrdini = Reader("PathFileOrdini").ToString
-        .FileAnag = Reader("FileAnag").ToString
-        .FileDoc = Reader("FileDoc").ToString
-        .FileOrdini = Reader("FileOrdini").ToString
-        ' Columns read with CType, as here, must not be NULL, because a DBNull value throws on
-        ' the cast. Columns read with ToString turn NULL into an empty string.
-        .DataImportAnag = CType(Reader("DataImportAnag"), Date)
-        .IDUnitaMisuraAcq = CType(Reader("IDUnitaMisuraAcq"), Integer)
-        .FLPrezziCartone = CType(Reader("FLPrezziCartone"), Boolean)
-        ' FLVarArtInfo is not read from the row, so it is always empty after GetItem; an UpdItem
-        ' on an item loaded here sends an empty array for @FLVarArtInfo.
-        .FLVarArtInfo = New Byte() {}
-        .IDSchemaPagForn = CType(Reader("IDSchemaPagForn"), Integer)
-        .Referente1_Nominativo = Reader("Referente1_Nominativo").ToString
-        .Referente1_Titolo = Reader("Referente1_Titolo").ToString
-        .Referente1_NumTelUff = Reader("Referente1_NumTelUff").ToString
-        .Referente1_NumTelCell = Reader("Referente1_NumTelCell").ToString
-        .Referente1_NumTelFax = Reader("Referente1_NumTelFax").ToString
-        .Referente1_IndEMail = Reader("Referente1_IndEMail").ToString
-        .Referente2_Nominativo = Reader("Referente2_Nominativo").ToString
-        .Referente2_Titolo = Reader("Referente2_Titolo").ToString
-        .Referente2_NumTelUff = Reader("Referente2_NumTelUff").ToString
-        .Referente2_NumTelCell = Reader("Referente2_NumTelCell").ToString
-        .Referente2_NumTelFax = Reader("Referente2_NumTelFax").ToString
-        .Referente2_IndEMail = Reader("Referente2_IndEMail").ToString
-        .Referente3_Nominativo = Reader("Referente3_Nominativo").ToString
-        .Referente3_Titolo = Reader("Referente3_Titolo").ToString
-        .Referente3_NumTelUff = Reader("Referente3_NumTelUff").ToString
-        .Referente3_NumTelCell = Reader("Referente3_NumTelCell").ToString
-        .Referente3_NumTelFax = Reader("Referente3_NumTelFax").ToString
-        .Referente3_IndEMail = Reader("Referente3_IndEMail").ToString
-        .Referente4_Nominativo = Reader("Referente4_Nominativo").ToString
-        .Referente4_Titolo = Reader("Referente4_Titolo").ToString
-        .Referente4_NumTelUff = Reader("Referente4_NumTelUff").ToString
-        .Referente4_NumTelCell = Reader("Referente4_NumTelCell").ToString
-        .Referente4_NumTelFax = Reader("Referente4_NumTelFax").ToString
-        .Referente4_IndEMail = Reader("Referente4_IndEMail").ToString
-        .Referente5_Nominativo = Reader("Referente5_Nominativo").ToString
-        .Referente5_Titolo = Reader("Referente5_Titolo").ToString
-        .Referente5_NumTelUff = Reader("Referente5_NumTelUff").ToString
-        .Referente5_NumTelCell = Reader("Referente5_NumTelCell").ToString
-        .Referente5_NumTelFax = Reader("Referente5_NumTelFax").ToString
-        .Referente5_IndEMail = Reader("Referente5_IndEMail").ToString
-        .Nota = Reader("Nota").ToString
-        .CC_Banca = Reader("CC_Banca").ToString
-        .CC_Filiale = Reader("CC_Filiale").ToString
-        .CC_FilialeIndirizzo = Reader("CC_FilialeIndirizzo").ToString
-        .CC_IBAN = Reader("CC_IBAN").ToString
-        .IsCeDi = CType(Reader("FLCeDi"), Boolean)
-        .DocAcqNumAuto = CType(Reader("FLDocAcqNumAuto"), Boolean)
-        .DocAcqDataMovMerceNow = CType(Reader("FLDocAcqDataMovMerceNow"), Boolean)
-        .IsEstero = CType(Reader("FLEstero"), Boolean)
-        .IsTabacchi = CType(Reader("FLTabacchi"), Boolean)
-        ' The row version is kept as a raw Object. It is passed back unchanged as the original
-        ' timestamp by UpdItem and DelItem.
-        .TimeStamp = Reader("TimeStampCol")
-      End With
-    End If
-    Reader.Close()
+    Try
+      If Reader.Read Then
+        With Item
+          .ID = CType(Reader("IDFornitore"), Integer)
+          .CodPriorita = CType(Reader("CodPriorita"), Byte)
+          .Descrizione = Reader("Descrizione").ToString
+          .RagioneSociale = Reader("RagioneSociale").ToString
+          .Codice = Reader("Codice").ToString
+          .Indirizzo = Reader("Indirizzo").ToString
+          .Citta = Reader("Citta").ToString
+          .CAP = Reader("CAP").ToString
+          .Provincia = Reader("Provincia").ToString
+          .IndirizzoMail = Reader("IndirizzoMail").ToString
+          .Telefono1 = Reader("Telefono1").ToString
+          .Telefono2 = Reader("Telefono2").ToString
+          .PartitaIVA = Reader("PartitaIVA").ToString
+          .CodiceFiscale = Reader("CodiceFiscale").ToString
+          ' The column value goes through Short before the enum cast. Numbers not defined in the
+          ' enum are kept as they are, without error.
+          .CodTipoFileAnag = CType(CShort(Reader("CodTipoFileAnag")), Enumerati.Fornitore_TipoFileAnagArt)
+          .CodTipoFileDoc = CType(CShort(Reader("CodTipoFileDoc")), Enumerati.Fornitore_TipoFileDoc)
+          .CodTipoFileOrdini = CType(CShort(Reader("CodTipoFileOrdini")), Enumerati.Fornitore_TipoFileOrdini)
+          .PathFileAnag = Reader("PathFileAnag").ToString
+          .PathFileDoc = Reader("PathFileDoc").ToString
+          .PathFileOrdini = Reader("PathFileOrdini").ToString
+          .FileAnag = Reader("FileAnag").ToString
+          .FileDoc = Reader("FileDoc").ToString
+          .FileOrdini = Reader("FileOrdini").ToString
+          ' Columns read with CType, as here, must not be NULL, because a DBNull value throws on
+          ' the cast. Columns read with ToString turn NULL into an empty string.
+          .DataImportAnag = CType(Reader("DataImportAnag"), Date)
+          .IDUnitaMisuraAcq = CType(Reader("IDUnitaMisuraAcq"), Integer)
+          .FLPrezziCartone = CType(Reader("FLPrezziCartone"), Boolean)
+          ' FLVarArtInfo is not read from the row, so it is always empty after GetItem; an UpdItem
+          ' on an item loaded here sends an empty array for @FLVarArtInfo.
+          .FLVarArtInfo = New Byte() {}
+          .IDSchemaPagForn = CType(Reader("IDSchemaPagForn"), Integer)
+          .Referente1_Nominativo = Reader("Referente1_Nominativo").ToString
+          .Referente1_Titolo = Reader("Referente1_Titolo").ToString
+          .Referente1_NumTelUff = Reader("Referente1_NumTelUff").ToString
+          .Referente1_NumTelCell = Reader("Referente1_NumTelCell").ToString
+          .Referente1_NumTelFax = Reader("Referente1_NumTelFax").ToString
+          .Referente1_IndEMail = Reader("Referente1_IndEMail").ToString
+          .Referente2_Nominativo = Reader("Referente2_Nominativo").ToString
+          .Referente2_Titolo = Reader("Referente2_Titolo").ToString
+          .Referente2_NumTelUff = Reader("Referente2_NumTelUff").ToString
+          .Referente2_NumTelCell = Reader("Referente2_NumTelCell").ToString
+          .Referente2_NumTelFax = Reader("Referente2_NumTelFax").ToString
+          .Referente2_IndEMail = Reader("Referente2_IndEMail").ToString
+          .Referente3_Nominativo = Reader("Referente3_Nominativo").ToString
+          .Referente3_Titolo = Reader("Referente3_Titolo").ToString
+          .Referente3_NumTelUff = Reader("Referente3_NumTelUff").ToString
+          .Referente3_NumTelCell = Reader("Referente3_NumTelCell").ToString
+          .Referente3_NumTelFax = Reader("Referente3_NumTelFax").ToString
+          .Referente3_IndEMail = Reader("Referente3_IndEMail").ToString
+          .Referente4_Nominativo = Reader("Referente4_Nominativo").ToString
+          .Referente4_Titolo = Reader("Referente4_Titolo").ToString
+          .Referente4_NumTelUff = Reader("Referente4_NumTelUff").ToString
+          .Referente4_NumTelCell = Reader("Referente4_NumTelCell").ToString
+          .Referente4_NumTelFax = Reader("Referente4_NumTelFax").ToString
+          .Referente4_IndEMail = Reader("Referente4_IndEMail").ToString
+          .Referente5_Nominativo = Reader("Referente5_Nominativo").ToString
+          .Referente5_Titolo = Reader("Referente5_Titolo").ToString
+          .Referente5_NumTelUff = Reader("Referente5_NumTelUff").ToString
+          .Referente5_NumTelCell = Reader("Referente5_NumTelCell").ToString
+          .Referente5_NumTelFax = Reader("Referente5_NumTelFax").ToString
+          .Referente5_IndEMail = Reader("Referente5_IndEMail").ToString
+          .Nota = Reader("Nota").ToString
+          .CC_Banca = Reader("CC_Banca").ToString
+          .CC_Filiale = Reader("CC_Filiale").ToString
+          .CC_FilialeIndirizzo = Reader("CC_FilialeIndirizzo").ToString
+          .CC_IBAN = Reader("CC_IBAN").ToString
+          .IsCeDi = CType(Reader("FLCeDi"), Boolean)
+          .DocAcqNumAuto = CType(Reader("FLDocAcqNumAuto"), Boolean)
+          .DocAcqDataMovMerceNow = CType(Reader("FLDocAcqDataMovMerceNow"), Boolean)
+          .IsEstero = CType(Reader("FLEstero"), Boolean)
+          .IsTabacchi = CType(Reader("FLTabacchi"), Boolean)
+          ' The row version is kept as a raw Object. It is passed back unchanged as the original
+          ' timestamp by UpdItem and DelItem.
+          .TimeStamp = Reader("TimeStampCol")
+        End With
+      End If
+    Finally
+      Reader.Close()
+    End Try
     Return Item
   End Function
 

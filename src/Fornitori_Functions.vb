@@ -142,43 +142,45 @@ Public Class FornPuntiVendita
         Dim Reader As SqlClient.SqlDataReader = _MSSqlServer.ExecuteReader(StrSQL, _DBConn, CommandBehavior.SingleResult, 360)
         Dim RetItem As New FornPuntoVendita
 
-        With RetItem
-            .SetDefault()
+        Try
+            With RetItem
+                .SetDefault()
 
-            If Reader.Read() Then
-                .ID = CType(Reader("IDPVForn"), Int64)
-                .IDFornitore = CType(Reader("IDFornitore"), Int32)
-                .IDPV = CType(Reader("IDPV"), Int32)
-                .CodIDMercato = Reader("CodIDMercato").ToString()
+                If Reader.Read() Then
+                    .ID = CType(Reader("IDPVForn"), Int64)
+                    .IDFornitore = CType(Reader("IDFornitore"), Int32)
+                    .IDPV = CType(Reader("IDPV"), Int32)
+                    .CodIDMercato = Reader("CodIDMercato").ToString()
 
-                .GiorniConsegna = CType(Reader("GiorniConsegna"), GiorniConsegna)
+                    .GiorniConsegna = CType(Reader("GiorniConsegna"), GiorniConsegna)
 
-                .DocAcqCostoAggPerc = CType(Reader("DocAcqCostoAggPerc"), Decimal)
-                .DocAcqCostoAggVal = CType(Reader("DocAcqCostoAggVal"), Decimal)
-                .DocAcqScontoPerc = CType(Reader("DocAcqScontoPerc"), Decimal)
-                .DocAcqScontoVal = CType(Reader("DocAcqScontoVal"), Decimal)
-                .DocAcqSpeseTrasportoPerc = CType(Reader("DocAcqSpeseTrasportoPerc"), Decimal)
-                .DocAcqSpeseTrasportoVal = CType(Reader("DocAcqSpeseTrasportoVal"), Decimal)
-                .FLOrdinePezzi = CType(Reader("FLOrdinePezzi"), Boolean)
+                    .DocAcqCostoAggPerc = CType(Reader("DocAcqCostoAggPerc"), Decimal)
+                    .DocAcqCostoAggVal = CType(Reader("DocAcqCostoAggVal"), Decimal)
+                    .DocAcqScontoPerc = CType(Reader("DocAcqScontoPerc"), Decimal)
+                    .DocAcqScontoVal = CType(Reader("DocAcqScontoVal"), Decimal)
+                    .DocAcqSpeseTrasportoPerc = CType(Reader("DocAcqSpeseTrasportoPerc"), Decimal)
+                    .DocAcqSpeseTrasportoVal = CType(Reader("DocAcqSpeseTrasportoVal"), Decimal)
+                    .FLOrdinePezzi = CType(Reader("FLOrdinePezzi"), Boolean)
 
-                .CodTipoTrasmOrdine = CType(Reader("CodTipoTrasmOrdine"), TipoTrasmOrdine)
-                .Ordini_IndirizzoMail = Reader("Ordini_IndirizzoMail").ToString()
-                .Ordini_FTPCheckUploadSize = CType(Reader("Ordini_FTPCheckUploadSize"), Boolean)
-                .Ordini_FTPNumRetry = CType(Reader("Ordini_FTPNumRetry"), Byte)
-                .Ordini_FTPOverwrite = CType(Reader("Ordini_FTPOverwrite"), Boolean)
-                .Ordini_FTPPassive = CType(Reader("Ordini_FTPPassive"), Boolean)
-                .Ordini_FTPServerAddress = Reader("Ordini_FTPServerAddress").ToString()
-                .Ordini_FTPServerRoot = Reader("Ordini_FTPServerRoot").ToString()
-                .Ordini_FTPUserName = Reader("Ordini_FTPUserName").ToString
-                .Ordini_FTPUserPwd = Stringhe.Decode(Reader("Ordini_FTPUserPwd").ToString(), "CRYPT_KEY_PLACEHOLDER")
-                .Ordini_FTPTimeOut = CType(Reader("Ordini_FTPTimeOut"), Int16)
+                    .CodTipoTrasmOrdine = CType(Reader("CodTipoTrasmOrdine"), TipoTrasmOrdine)
+                    .Ordini_IndirizzoMail = Reader("Ordini_IndirizzoMail").ToString()
+                    .Ordini_FTPCheckUploadSize = CType(Reader("Ordini_FTPCheckUploadSize"), Boolean)
+                    .Ordini_FTPNumRetry = CType(Reader("Ordini_FTPNumRetry"), Byte)
+                    .Ordini_FTPOverwrite = CType(Reader("Ordini_FTPOverwrite"), Boolean)
+                    .Ordini_FTPPassive = CType(Reader("Ordini_FTPPassive"), Boolean)
+                    .Ordini_FTPServerAddress = Reader("Ordini_FTPServerAddress").ToString()
+                    .Ordini_FTPServerRoot = Reader("Ordini_FTPServerRoot").ToString()
+                    .Ordini_FTPUserName = Reader("Ordini_FTPUserName").ToString
+                    .Ordini_FTPUserPwd = Stringhe.Decode(Reader("Ordini_FTPUserPwd").ToString(), "CRYPT_KEY_PLACEHOLDER")
+                    .Ordini_FTPTimeOut = CType(Reader("Ordini_FTPTimeOut"), Int16)
 
-                .TimeStamp = Reader("TimeStampCol")
+                    .TimeStamp = Reader("TimeStampCol")
 
-            End If
-        End With
-
-        Reader.Close()
+                End If
+            End With
+        Finally
+            Reader.Close()
+        End Try
 
         Return RetItem
     End Function
@@ -202,7 +204,7 @@ Public Class FornPuntiVendita
         End With
 
         _MSSqlServer.ExecStoredProcedure(ItemSP, _DBConn, , 360)
-        Item.ID = CType(ItemSP.IDFieldValue, Int32)
+        Item.ID = CType(ItemSP.IDFieldValue, Int64)
         Item.TimeStamp = ItemSP.TimeStampFieldValue
         Sydadex.Shared.Log.WriteSPLog(Sydadex.Shared.Log.LevelType.DEBUG, , "FornPuntiVendita AddItem", ItemSP.ParamNames, ItemSP.ParamValues)
     End Sub
@@ -349,7 +351,7 @@ Public Class GruppiArticoli
                 ' Gruppo non presente in tabella, lo aggiungo
                 Dim NewItem As New Sydadex.Anag.GruppiArticoli.GruppoArticoli
                 NewItem.SetDefault()
-                NewItem.Codice = Codice.ToString
+                NewItem.Codice = Codice.Trim
                 NewItem.Descrizione = String.Format("Gruppo Articoli {0}", Codice)
                 Me.AddItem(NewItem)
                 RetValue = NewItem.ID
@@ -365,20 +367,22 @@ Public Class GruppiArticoli
         Dim Reader As SqlClient.SqlDataReader = _MSSqlServer.ExecuteReader(StrSQL, _DBConn, System.Data.CommandBehavior.SingleResult, 360)
         Dim RetItem As New GruppoArticoli
 
-        With RetItem
-            .SetDefault()
+        Try
+            With RetItem
+                .SetDefault()
 
-            If Reader.Read() Then
-                .ID = CType(Reader("IDGruppoArt"), Int32)
-                .Codice = Reader("Codice").ToString()
-                .Descrizione = Reader("Descrizione").ToString()
+                If Reader.Read() Then
+                    .ID = CType(Reader("IDGruppoArt"), Int32)
+                    .Codice = Reader("Codice").ToString()
+                    .Descrizione = Reader("Descrizione").ToString()
 
-                .TimeStamp = Reader("TimeStampCol")
+                    .TimeStamp = Reader("TimeStampCol")
 
-            End If
-        End With
-
-        Reader.Close()
+                End If
+            End With
+        Finally
+            Reader.Close()
+        End Try
 
         Return RetItem
     End Function

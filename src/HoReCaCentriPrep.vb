@@ -249,9 +249,9 @@ Public Class HoReCaCentriPrep
 			If disposing Then
 				If _DBConn.State = ConnectionState.Open Then
 					_DBConn.Close()
-					_DBConn.Dispose()
-					_DBConn = Nothing
 				End If
+				_DBConn.Dispose()
+				_DBConn = Nothing
 			End If
 		End If
 		Me.disposedValue = True

@@ -203,7 +203,7 @@ Public Class HoReCaReparti
 			objReparto.SetDefault()
 			objReparto.IDPV = IDPV
 			objReparto.IDRepartoCassa = IDRepCassa
-			objReparto.Descrizione = Descrizione
+			objReparto.Descrizione = Descrizione.Trim
 			objReparto.IDAliquotaIVAMescita = IDAliquotaIVAMescita
 			objReparto.IDAliquotaIVAVendita = IDAliquotaIVAVendita
 			AddItem(objReparto)

@@ -32,11 +32,11 @@ Public Class ImpExcelMapColonne
 #End Region
 
 	''' <summary>
-	''' Cache from CodInfoAnagExcel to CodColonna, filled by the first GetItemCode call and
-	''' never refreshed. Later calls with another IDImpExcelTestata, or after Clear or AddItems,
-	''' still read the first result.
+	''' Cache from CodInfoAnagExcel to CodColonna of the header _dtMapsID, filled by GetItemCode
+	''' and dropped by Clear and AddItem.
 	''' </summary>
 	Private _dtMaps As Hashtable
+	Private _dtMapsID As Integer
 
 	''' <summary>
 	''' Rows with an empty CodInfoAnagExcel are not loaded. An unknown code returns an empty
@@ -46,7 +46,7 @@ Public Class ImpExcelMapColonne
 		Dim strSQL As String
 		Dim objCol As Object
 
-		If _dtMaps Is Nothing Then
+		If _dtMaps Is Nothing OrElse _dtMapsID <> IDImpExcelTestata Then
 			strSQL = String.Format("SELECT {0} FROM {1} WHERE {2} = {3} AND {4} <> ''", _
 								   String.Join(",", {"CodColonna", "CodInfoAnagExcel"}), _
 								   "ImpExcelMapColonna", _
@@ -54,6 +54,7 @@ Public Class ImpExcelMapColonne
 								   "CodInfoAnagExcel")
 
 			_dtMaps = New MSSqlServer().GetHashTable(strSQL, "CodInfoAnagExcel", "CodColonna", _DBConn)
+			_dtMapsID = IDImpExcelTestata
 		End If
 
 		objCol = _dtMaps(CodInfoAnagExcel)
@@ -100,6 +101,7 @@ Public Class ImpExcelMapColonne
 							   "IDImpExcelTestata", IDImpExcelTestata)
 
 		Call New MSSqlServer().ExecuteNonQuery(strSQL, _DBConn, 30)
+		_dtMaps = Nothing
 	End Sub
 
 	Public Sub AddItem(ByRef Item As ImpExcelMapColonna)
@@ -114,6 +116,7 @@ Public Class ImpExcelMapColonne
 		Call New MSSqlServer().ExecStoredProcedure(objMSSQLStoredProc, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 
 		Item.TimeStamp = objMSSQLStoredProc.TimeStampFieldValue
+		_dtMaps = Nothing
 	End Sub
 
 	Public Sub New(ByVal DBParams As MSSqlServer.DBParams)

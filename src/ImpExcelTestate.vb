@@ -91,49 +91,52 @@ Public Class ImpExcelTestate
     ' Defaults are set before Read, so a missing ID returns ID = -1 and empty fields instead of
     ' zeros.
     Ret.SetDefault()
-    If drItems.Read Then
-      ' Columns read with CInt, CShort, CBool, CByte or CDec must not be NULL in the view. Text
-      ' columns go through ToString, so NULL becomes an empty string.
-      Ret.ID = CInt(drItems("IDImpExcelTestata"))
-      Ret.CodTipo = CType(CShort(drItems("CodTipo")), ImpExcelAnagInfo.TipoAnag)
-      Ret.Descrizione = drItems("Descrizione").ToString
-      Ret.FullFileName = drItems("FullFileName").ToString
-      Ret.OffSetRighe = CShort(drItems("OffSetRighe"))
-      Ret.NomeFoglio = drItems("NomeFoglio").ToString
-      Ret.IDClusterPrezzi = CInt(drItems("IDClusterPrezzi"))
-      Ret.IDFornitore = CInt(drItems("IDFornitore"))
-      Ret.IDReparto = CInt(drItems("IDReparto"))
-      Ret.IDCategoria = CInt(drItems("IDCategoria"))
-      Ret.IDClasse = CInt(drItems("IDClasse"))
-      Ret.IDAliquotaIVA = CInt(drItems("IDAliquotaIVA"))
-      Ret.IDUnitaMisuraAcq = CInt(drItems("IDUnitaMisuraAcq"))
-      Ret.SelFile = CBool(drItems("FLSelFile"))
-      Ret.RigaTestata = CBool(drItems("FLRigaTestata"))
-      Ret.AzzeraOrdinabilita = CBool(drItems("FLAzzeraOrdinabilita"))
-      Ret.ChiediDateValidita = CBool(drItems("FLChiediDateValidita"))
-      Ret.ImportaDescArtForn = CBool(drItems("FLImportaDescArtForn"))
-      Ret.UsaPrimoFoglio = CBool(drItems("FLUsaPrimoFoglio"))
-      Ret.UsaDescrArtForn = CBool(drItems("FLUsaDescrArtForn"))
-      Ret.UsaUnitaMisuraConf = CBool(drItems("FLUsaUnitaMisuraConf"))
-      Ret.UsaUnitaMisuraAcq = CBool(drItems("FLUsaUnitaMisuraAcq"))
-      Ret.UsaAlberoMerceologico = CBool(drItems("FLUsaAlberoMerceologico"))
-      Ret.UsaPrezzoVendConsigliato = CBool(drItems("FLUsaPrezzoVendConsigliato"))
-      Ret.SpostaCodiciCassa = CBool(drItems("FLSpostaCodiciCassa"))
-      Ret.SpostaCodiciArtForn = CBool(drItems("FLSpostaCodiciArtForn"))
-      Ret.DecArrotondamento = CByte(drItems("DecArrotondamento"))
-      Ret.Nota = drItems("Nota").ToString
-      ' The row version is kept as a raw object. UpdItem and DelItem send it back unchanged as
-      ' the concurrency check value.
-      Ret.TimeStamp = drItems("TimeStampCol")
-      Ret.CodClusterPrezzi = drItems("CodClusterPrezzi").ToString
-      Ret.CodForn = drItems("CodForn").ToString
-      Ret.CodRepCassa = drItems("CodRepCassa").ToString
-      Ret.CodCategoria = drItems("CodCategoria").ToString
-      Ret.CodClasse = drItems("CodClasse").ToString
-      Ret.SiglaUMAcq = drItems("SiglaUMAcq").ToString
-      Ret.AliquotaIVA = CDec(drItems("AliquotaIVA"))
-    End If
-    drItems.Close()
+    Try
+      If drItems.Read Then
+        ' Columns read with CInt, CShort, CBool, CByte or CDec must not be NULL in the view. Text
+        ' columns go through ToString, so NULL becomes an empty string.
+        Ret.ID = CInt(drItems("IDImpExcelTestata"))
+        Ret.CodTipo = CType(CShort(drItems("CodTipo")), ImpExcelAnagInfo.TipoAnag)
+        Ret.Descrizione = drItems("Descrizione").ToString
+        Ret.FullFileName = drItems("FullFileName").ToString
+        Ret.OffSetRighe = CShort(drItems("OffSetRighe"))
+        Ret.NomeFoglio = drItems("NomeFoglio").ToString
+        Ret.IDClusterPrezzi = CInt(drItems("IDClusterPrezzi"))
+        Ret.IDFornitore = CInt(drItems("IDFornitore"))
+        Ret.IDReparto = CInt(drItems("IDReparto"))
+        Ret.IDCategoria = CInt(drItems("IDCategoria"))
+        Ret.IDClasse = CInt(drItems("IDClasse"))
+        Ret.IDAliquotaIVA = CInt(drItems("IDAliquotaIVA"))
+        Ret.IDUnitaMisuraAcq = CInt(drItems("IDUnitaMisuraAcq"))
+        Ret.SelFile = CBool(drItems("FLSelFile"))
+        Ret.RigaTestata = CBool(drItems("FLRigaTestata"))
+        Ret.AzzeraOrdinabilita = CBool(drItems("FLAzzeraOrdinabilita"))
+        Ret.ChiediDateValidita = CBool(drItems("FLChiediDateValidita"))
+        Ret.ImportaDescArtForn = CBool(drItems("FLImportaDescArtForn"))
+        Ret.UsaPrimoFoglio = CBool(drItems("FLUsaPrimoFoglio"))
+        Ret.UsaDescrArtForn = CBool(drItems("FLUsaDescrArtForn"))
+        Ret.UsaUnitaMisuraConf = CBool(drItems("FLUsaUnitaMisuraConf"))
+        Ret.UsaUnitaMisuraAcq = CBool(drItems("FLUsaUnitaMisuraAcq"))
+        Ret.UsaAlberoMerceologico = CBool(drItems("FLUsaAlberoMerceologico"))
+        Ret.UsaPrezzoVendConsigliato = CBool(drItems("FLUsaPrezzoVendConsigliato"))
+        Ret.SpostaCodiciCassa = CBool(drItems("FLSpostaCodiciCassa"))
+        Ret.SpostaCodiciArtForn = CBool(drItems("FLSpostaCodiciArtForn"))
+        Ret.DecArrotondamento = CByte(drItems("DecArrotondamento"))
+        Ret.Nota = drItems("Nota").ToString
+        ' The row version is kept as a raw object. UpdItem and DelItem send it back unchanged as
+        ' the concurrency check value.
+        Ret.TimeStamp = drItems("TimeStampCol")
+        Ret.CodClusterPrezzi = drItems("CodClusterPrezzi").ToString
+        Ret.CodForn = drItems("CodForn").ToString
+        Ret.CodRepCassa = drItems("CodRepCassa").ToString
+        Ret.CodCategoria = drItems("CodCategoria").ToString
+        Ret.CodClasse = drItems("CodClasse").ToString
+        Ret.SiglaUMAcq = drItems("SiglaUMAcq").ToString
+        Ret.AliquotaIVA = CDec(drItems("AliquotaIVA"))
+      End If
+    Finally
+      drItems.Close()
+    End Try
     Return Ret
   End Function
 

@@ -86,13 +86,13 @@ Public Class InfoComuni
   Protected Overridable Sub Dispose(ByVal disposing As Boolean)
     If Not Me.disposedValue Then
       If disposing Then
-        ' The connection is closed only when it is open. The cached table is released either
-        ' way.
+        ' The connection is closed when it is open, and released either way, as is the cached
+        ' table.
         If _DBConn.State = ConnectionState.Open Then
           _DBConn.Close()
-          _DBConn.Dispose()
-          _DBConn = Nothing
         End If
+        _DBConn.Dispose()
+        _DBConn = Nothing
         If Not _dtInfoComuni Is Nothing Then
           _dtInfoComuni.Dispose()
           _dtInfoComuni = Nothing

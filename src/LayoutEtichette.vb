@@ -331,9 +331,9 @@ Public Class LayoutEtichette
             If disposing Then
                 If _DBConn.State = ConnectionState.Open Then
                     _DBConn.Close()
-                    _DBConn.Dispose()
-                    _DBConn = Nothing
                 End If
+                _DBConn.Dispose()
+                _DBConn = Nothing
             End If
         End If
         Me.disposedValue = True

@@ -75,9 +75,9 @@ Public Class LocStrings
             If disposing Then
                 If _DBConn.State = ConnectionState.Open Then
                     _DBConn.Close()
-                    _DBConn.Dispose()
-                    _DBConn = Nothing
                 End If
+                _DBConn.Dispose()
+                _DBConn = Nothing
 
                 If _dtLocStrings IsNot Nothing Then
                     _dtLocStrings = Nothing

@@ -44,10 +44,10 @@ Public Class LocStringsWeb
         If Not disposedValue Then
             If disposing Then
                 If _DBConn.State = ConnectionState.Open Then
-                    ' - close and dispose connection
+                    ' - close connection, then dispose it
                     _DBConn.Close()
-                    _DBConn.Dispose()
                 End If
+                _DBConn.Dispose()
             End If
         End If
         ' Set even when disposing is False, so later calls do nothing.

@@ -50,19 +50,22 @@ Public Class OperatoriProd
     'inizializza
     RetItem.SetDefault()
     'legge elemento
-    If dr.Read Then
-      RetItem.ID = dr.Item("IDOperatoreProd")
-      RetItem.IDPV = dr.Item("IDPV")
-      RetItem.Codice = dr.Item("Codice").ToString
-      RetItem.Descrizione = dr.Item("Descrizione").ToString
-      RetItem.CostoOrario = CDec(dr.Item("CostoOrario"))
-      RetItem.Attivo = CBool(dr.Item("FLAttivo"))
-      'recupera il timestamp. è un campo timespan restituito come array di byte, pertanto è molto oneroso passare attraverso una property public
-      'sarà la procedura di update a gestire il recupero del timestamp lato server, oltre che il controllo di chiave concorrente
-      RetItem.TimeStamp = dr.Item("TimeStampCol")
-    End If
-    'chiude recordset
-    dr.Close()
+    Try
+      If dr.Read Then
+        RetItem.ID = dr.Item("IDOperatoreProd")
+        RetItem.IDPV = dr.Item("IDPV")
+        RetItem.Codice = dr.Item("Codice").ToString
+        RetItem.Descrizione = dr.Item("Descrizione").ToString
+        RetItem.CostoOrario = CDec(dr.Item("CostoOrario"))
+        RetItem.Attivo = CBool(dr.Item("FLAttivo"))
+        'recupera il timestamp. è un campo timespan restituito come array di byte, pertanto è molto oneroso passare attraverso una property public
+        'sarà la procedura di update a gestire il recupero del timestamp lato server, oltre che il controllo di chiave concorrente
+        RetItem.TimeStamp = dr.Item("TimeStampCol")
+      End If
+    Finally
+      'chiude recordset
+      dr.Close()
+    End Try
     'ritorna
     Return RetItem
   End Function

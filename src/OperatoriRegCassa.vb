@@ -113,7 +113,7 @@ Public Class OperatoriRegCassa
 
 				Item.SetDefault()
 				Item.IDPV = IDPV
-				Item.Codice = Codice.ToString
+				Item.Codice = Codice.Trim
 				Item.Descrizione = String.Format("Operatore {0}", Codice)
 
 				AddItem(Item)
@@ -160,28 +160,30 @@ Public Class OperatoriRegCassa
 
 			GetItem.SetDefault()
 
-			If .Read Then
+			Try
+				If .Read Then
 
-				GetItem.ID = .Item("IDOperatoreRegCassa")
-				GetItem.IDPV = .Item("IDPV")
-				GetItem.FLAbilitato = .Item("FLAbilitato")
-				GetItem.Codice = .Item("Codice").ToString()
-				GetItem.Password = [Shared].Stringhe.Decode(.Item("Password").ToString, "<ENCODING_KEY>")
-				GetItem.Descrizione = .Item("Descrizione").ToString()
-				GetItem.CodAbilitazioni = CType(CLng(.Item("CodAbilitazioni")), Abilitazioni)
-				GetItem.CodRapporti = CType(CLng(.Item("CodRapporti")), Rapporti)
-				GetItem.PrelievoMax = .Item("PrelievoMax")
-				GetItem.PrelievoMin = .Item("PrelievoMin")
-				GetItem.VersamentoMax = .Item("VersamentoMax")
-				GetItem.VersamentoMin = .Item("VersamentoMin")
-				GetItem.ResoMax = .Item("ResoMax")
-				GetItem.ResoMin = .Item("ResoMin")
-				GetItem.Nota = .Item("Nota").ToString()
-				GetItem.TimeStamp = .Item("TimeStampCol")
+					GetItem.ID = .Item("IDOperatoreRegCassa")
+					GetItem.IDPV = .Item("IDPV")
+					GetItem.FLAbilitato = .Item("FLAbilitato")
+					GetItem.Codice = .Item("Codice").ToString()
+					GetItem.Password = [Shared].Stringhe.Decode(.Item("Password").ToString, "<ENCODING_KEY>")
+					GetItem.Descrizione = .Item("Descrizione").ToString()
+					GetItem.CodAbilitazioni = CType(CLng(.Item("CodAbilitazioni")), Abilitazioni)
+					GetItem.CodRapporti = CType(CLng(.Item("CodRapporti")), Rapporti)
+					GetItem.PrelievoMax = .Item("PrelievoMax")
+					GetItem.PrelievoMin = .Item("PrelievoMin")
+					GetItem.VersamentoMax = .Item("VersamentoMax")
+					GetItem.VersamentoMin = .Item("VersamentoMin")
+					GetItem.ResoMax = .Item("ResoMax")
+					GetItem.ResoMin = .Item("ResoMin")
+					GetItem.Nota = .Item("Nota").ToString()
+					GetItem.TimeStamp = .Item("TimeStampCol")
 
-			End If
-
-			.Close()
+				End If
+			Finally
+				.Close()
+			End Try
 
 		End With
 

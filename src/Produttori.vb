@@ -436,8 +436,7 @@ Public Class Produttori
                               ByVal MakeItem As Boolean) As Integer
 
         ' Single quotes are doubled so the code stays one string literal; for example, AB'1
-        ' becomes AB''1. Trim applies only to the lookup, and a record created below stores
-        ' Codice as given.
+        ' becomes AB''1. The lookup and a record created below both use the trimmed Codice.
         Dim sql As String = String.Format("SELECT {0} FROM {1} WHERE {2} = '{3}'", _
             "IDProduttore", "Produttore", "Codice", Codice.Replace("'", "''").Trim)
         Dim deposito As Object = _MSSqlServer.ExecuteScalar(sql, _DBConn)
@@ -450,7 +449,7 @@ Public Class Produttori
             If MakeItem Then
                 Dim prod As New Produttore
                 prod.SetDefault()
-                prod.Codice = Codice.ToString
+                prod.Codice = Codice.Trim
                 ' For example, Codice "X12" gets Descrizione "Produttore X12", so the new
                 ' record never has an empty description.
                 prod.Descrizione = "Produttore " & Codice

@@ -51,9 +51,9 @@ Public Class Provenienze
       If disposing Then
         If _DBConn.State = ConnectionState.Open Then
           _DBConn.Close()
-          _DBConn.Dispose()
-          _DBConn = Nothing
         End If
+        _DBConn.Dispose()
+        _DBConn = Nothing
       End If
     End If
     Me.disposedValue = True
@@ -112,7 +112,7 @@ Public Class Provenienze
       If MakeItem Then
         Dim Item As Provenienza
         Item.SetDefault()
-        Item.Codice = Codice.ToString
+        Item.Codice = Codice.Trim
         Item.Descrizione = "Provenienza " & Codice
         Call AddItem(Item)
         IDPay = Item.ID

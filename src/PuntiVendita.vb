@@ -68,9 +68,8 @@ Partial Public Class PuntiVendita
         Dim Obj As Object
 
         ' A store qualifies only if it is not an external warehouse and DataDisattivazione is
-        ' exactly 1900-01-01. A store saved with the SetDefault value of 2050-12-31 is not
-        ' matched.
-        SQL = String.Format("SELECT TOP 1 {0} FROM {1} WHERE {2} = 0 AND {3} = '19000101'", "IDPV", "PuntoVendita", "FLMagEsterno", "DataDisattivazione")
+        ' 1900-01-01 (none) or still to come, as the SetDefault value of 2050-12-31.
+        SQL = String.Format("SELECT TOP 1 {0} FROM {1} WHERE {2} = 0 AND ({3} = '19000101' OR {3} > GETDATE())", "IDPV", "PuntoVendita", "FLMagEsterno", "DataDisattivazione")
 
         Obj = _MSSqlServer.ExecuteScalar(SQL, _DBConn)
         If Obj IsNot Nothing AndAlso Not IsDBNull(Obj) Then

@@ -33,19 +33,21 @@ Public Class RegCassaRiepiloghiIVA
 
 			GetItem.SetDefault()
 
-			If .Read Then
+			Try
+				If .Read Then
 
-				GetItem.ID = .Item("IDRegCassaRiepilogoIVA")
-				GetItem.IDRegCassaEOD = .Item("IDRegCassaEOD")
-				GetItem.Aliquota = .Item("Aliquota")
-				GetItem.Imponibile = .Item("Imponibile")
-				GetItem.Imposta = .Item("Imposta")
-				GetItem.Totale = .Item("Totale")
-				GetItem.TimeStamp = .Item("TimeStampCol")
+					GetItem.ID = .Item("IDRegCassaRiepilogoIVA")
+					GetItem.IDRegCassaEOD = .Item("IDRegCassaEOD")
+					GetItem.Aliquota = .Item("Aliquota")
+					GetItem.Imponibile = .Item("Imponibile")
+					GetItem.Imposta = .Item("Imposta")
+					GetItem.Totale = .Item("Totale")
+					GetItem.TimeStamp = .Item("TimeStampCol")
 
-			End If
-
-			.Close()
+				End If
+			Finally
+				.Close()
+			End Try
 
 		End With
 
@@ -68,7 +70,7 @@ Public Class RegCassaRiepiloghiIVA
 
 		_MSSqlServer.ExecStoredProcedure(SPDB, _DBConn, ReturnValueType.None, 360)
 
-		Item.ID = CInt(SPDB.IDFieldValue)
+		Item.ID = CLng(SPDB.IDFieldValue)
 		Item.TimeStamp = SPDB.TimeStampFieldValue
 
 		[Shared].Log.WriteSPLog([Shared].Log.LevelType.Debug, [Shared].Log.LoggerType.Default, "RegCassaRiepiloghiIVA AddItem", SPDB.ParamNames, SPDB.ParamValues, Nothing)

@@ -79,7 +79,7 @@ Public Class RegsCassa
 
 	' Wrapper
 	Public Function GetItemID(ByVal Codice As String, ByVal CodicePV As String, Optional ByVal MakeItem As Boolean = False) As Integer
-		' If the store code is not found, IDPV is -1 and is passed on as it is. TOP 1 takes a
+		' If the store code is not found, IDPV is -1 and no register is created. TOP 1 takes a
 		' single store if the code occurs more than once.
 		Dim SQLCmd As String
 		Dim obj As Object
@@ -90,7 +90,7 @@ Public Class RegsCassa
 
 		IDPV = If(obj Is Nothing OrElse IsDBNull(obj), -1, CType(obj, Integer))
 
-		Return GetItemID(Codice, IDPV, MakeItem)
+		Return GetItemID(Codice, IDPV, MakeItem AndAlso IDPV <> -1)
 	End Function
 
 	' Wrapper
@@ -114,33 +114,36 @@ Public Class RegsCassa
 		' If no row matches, the caller gets this default item with ID = -1.
 		Item.SetDefault()
 
-		If DRresult.Read Then
-			'>>> Leggi Registratore di Cassa dal DB
-			Item.ID = DRresult("IDRegCassa")
-			Item.IDPV = DRresult("IDPV")
-			Item.Codice = DRresult("Codice").ToString
-			Item.Descrizione = DRresult("Descrizione").ToString
+		Try
+			If DRresult.Read Then
+				'>>> Leggi Registratore di Cassa dal DB
+				Item.ID = DRresult("IDRegCassa")
+				Item.IDPV = DRresult("IDPV")
+				Item.Codice = DRresult("Codice").ToString
+				Item.Descrizione = DRresult("Descrizione").ToString
 
-			Item.CodModelloPrinter = DRresult("CodModelloPrinter")
-			Item.CodSottoModelloPrinter = DRresult("CodSottoModelloPrinter")
+				Item.CodModelloPrinter = DRresult("CodModelloPrinter")
+				Item.CodSottoModelloPrinter = DRresult("CodSottoModelloPrinter")
 
-			Item.FP_DeviceName = DRresult("FP_DeviceName").ToString
-			Item.FP_ComPort = DRresult("FP_ComPort").ToString
-			Item.FP_BaudRate = DRresult("FP_BaudRate")
-			Item.FP_DataBits = DRresult("FP_DataBits")
-			Item.FP_Parity = DRresult("FP_Parity")
-			Item.FP_StopBits = DRresult("FP_StopBits")
-			Item.FP_NumTransOnStart = DRresult("FP_NumTransOnStart")
+				Item.FP_DeviceName = DRresult("FP_DeviceName").ToString
+				Item.FP_ComPort = DRresult("FP_ComPort").ToString
+				Item.FP_BaudRate = DRresult("FP_BaudRate")
+				Item.FP_DataBits = DRresult("FP_DataBits")
+				Item.FP_Parity = DRresult("FP_Parity")
+				Item.FP_StopBits = DRresult("FP_StopBits")
+				Item.FP_NumTransOnStart = DRresult("FP_NumTransOnStart")
 
-			Item.TPTouch_RemoteCmdAddress = DRresult("TPTouch_RemoteCmdAddress").ToString
-			Item.TPTouch_RemoteCmdPort = DRresult("TPTouch_RemoteCmdPort")
-			Item.TPTouch_PathCartellaDati = DRresult("TPTouch_PathCartellaDati").ToString
+				Item.TPTouch_RemoteCmdAddress = DRresult("TPTouch_RemoteCmdAddress").ToString
+				Item.TPTouch_RemoteCmdPort = DRresult("TPTouch_RemoteCmdPort")
+				Item.TPTouch_PathCartellaDati = DRresult("TPTouch_PathCartellaDati").ToString
 
-			Item.TimeStamp = DRresult("TimeStampCol")
+				Item.TimeStamp = DRresult("TimeStampCol")
 
-			Item.IDClusterPrezzi = DRresult("IDClusterPrezzi")
-		End If
-		DRresult.Close()
+				Item.IDClusterPrezzi = DRresult("IDClusterPrezzi")
+			End If
+		Finally
+			DRresult.Close()
+		End Try
 
 		Return Item
 	End Function

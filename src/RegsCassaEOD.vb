@@ -112,7 +112,7 @@ Public Class RegsCassaEOD
 		_MSSqlServer.ExecStoredProcedure(SPData, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 
 		' The output parameters give the new ID and timestamp back to the caller's item.
-		Item.ID = CType(SPData.IDFieldValue, Integer)
+		Item.ID = CType(SPData.IDFieldValue, Long)
 		Item.TimeStamp = SPData.TimeStampFieldValue
 		Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.DB, "RegsCassaEOD AddItem", _
 				SPData.ParamNames, SPData.ParamValues)

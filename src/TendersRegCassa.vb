@@ -23,15 +23,15 @@ Public Class TendersRegCassa
 		Dim obj As Object
 		Dim IDPV As Integer
 
-		' The store code is trimmed before the lookup. An unknown store gives IDPV -1, which is
-		' passed on.
+		' The store code is trimmed before the lookup. An unknown store gives IDPV -1, and no
+		' tender is created for it.
 		SQLCmd = String.Format("SELECT TOP 1 {0} FROM {1} WHERE {2} = '{3}'", "IDPV", "PuntoVendita", "Codice", Replace(CodicePV.Trim, "'", "''"))
 		obj = _MSSqlServer.ExecuteScalar(SQLCmd, _DBConn)
 
 		IDPV = If(obj Is Nothing OrElse IsDBNull(obj), -1, CType(obj, Integer))
 
 		' With four arguments this calls the by-code overload.
-		Return GetItemID(Codice, IDPV, Descrizione, MakeItem)
+		Return GetItemID(Codice, IDPV, Descrizione, MakeItem AndAlso IDPV <> -1)
 	End Function
 
 	' ------------------------------------------------------------------------------------- **

@@ -92,25 +92,27 @@ Public Class UnitaMisura
         ret.SetDefault()
 
         ' Only the first row is read, so a missing ID leaves the defaults in place.
-        If dr.Read Then
-            With ret
-                .ID = CInt(dr("IDUnitaMisura"))
-                .Codice = dr("Codice").ToString
-                .Descrizione = dr("Descrizione").ToString
-                .Sigla = dr("Sigla").ToString
-                .SiglaUMRif = dr("SiglaUMRif").ToString
-                .CoefConvUMRif = CDec(dr("CoefConvUMRif"))
-                .Imballo = CBool(dr("FLImballo"))
-                .UMVendCorpo = CBool(dr("FLUMVendCorpo"))
-                .UMVendPeso = CBool(dr("FLUMVendPeso"))
-                .UMVendLun = CBool(dr("FLUMVendLun"))
-                .UMVendVol = CBool(dr("FLUMVendVol"))
-                .Predefinito = CBool(dr("FLDefault"))
-                .TimeStamp = dr("TimeStampCol")
-            End With
-        End If
-
-        dr.Close()
+        Try
+            If dr.Read Then
+                With ret
+                    .ID = CInt(dr("IDUnitaMisura"))
+                    .Codice = dr("Codice").ToString
+                    .Descrizione = dr("Descrizione").ToString
+                    .Sigla = dr("Sigla").ToString
+                    .SiglaUMRif = dr("SiglaUMRif").ToString
+                    .CoefConvUMRif = CDec(dr("CoefConvUMRif"))
+                    .Imballo = CBool(dr("FLImballo"))
+                    .UMVendCorpo = CBool(dr("FLUMVendCorpo"))
+                    .UMVendPeso = CBool(dr("FLUMVendPeso"))
+                    .UMVendLun = CBool(dr("FLUMVendLun"))
+                    .UMVendVol = CBool(dr("FLUMVendVol"))
+                    .Predefinito = CBool(dr("FLDefault"))
+                    .TimeStamp = dr("TimeStampCol")
+                End With
+            End If
+        Finally
+            dr.Close()
+        End Try
 
         Return ret
     End Function

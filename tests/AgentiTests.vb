@@ -104,4 +104,24 @@ Public Class AgentiTests
         End Using
     End Sub
 
+    ''' <summary>A table with 64-bit IDs and integer codes, through AnagBaseItemWithInt64IDAndIntCode.</summary>
+    Private Class Chiusure
+        Inherits AnagBaseItemWithInt64IDAndIntCode
+        Public Sub New(DBParams As MSSqlServer.DBParams)
+            MyBase.New(DBParams, "RegistratoreCassa_EOD", "RegistratoreCassa_EOD", "IDRegCassaEOD", "NumChiusura", {"IDRegCassaEOD"})
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub Int64IDsAboveTheInt32Range()
+        Const ID As Long = 3000000000L
+        _DB.Exec("INSERT INTO RegistratoreCassa_EOD (IDRegCassaEOD, IDRegCassa, NumChiusura, Data) VALUES (@P0, 1, 42, @P1)", ID, #2026-01-01#)
+        Using Chiusure As New Chiusure(_DB.DBParams)
+            Assert.Equal(ID, Chiusure.GetItemID(42))
+            Assert.Equal(42, Chiusure.GetItemCode(ID))
+            Assert.Equal({ID}, Chiusure.GetItemIDs("NumChiusura = 42"))
+            Assert.Equal({ID}, Chiusure.GetPageIDs(1, 10, "NumChiusura = 42"))
+        End Using
+    End Sub
+
 End Class

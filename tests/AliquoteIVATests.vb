@@ -29,11 +29,12 @@ Public Class AliquoteIVATests
             Dim Es = NewAliquota("JN4", 0D)
             Es.FatturaPA_CodNatura = Natura.N4
             Es.FatturaPA_RifNormativo = "Art. 10"
+            Es.Nota = "esente"
             IVA.AddItem(A22) : IVA.AddItem(A10) : IVA.AddItem(B22) : IVA.AddItem(Es)
             A22 = IVA.GetItem(A22.ID)
             A10 = IVA.GetItem(A10.ID)
             Dim Read = IVA.GetItem(Es.ID)
-            Assert.Equal({"JN4", "IVA JN4", "Art. 10"}, {Read.Codice, Read.Descrizione, Read.FatturaPA_RifNormativo})
+            Assert.Equal({"JN4", "IVA JN4", "Art. 10", "esente"}, {Read.Codice, Read.Descrizione, Read.FatturaPA_RifNormativo, Read.Nota})
             Assert.Equal(Natura.N4, Read.FatturaPA_CodNatura)
             Assert.Equal(10D, IVA.GetAliquotaByCod("J10"))
             Assert.Equal(0D, IVA.GetAliquotaByCod("NONE"))
@@ -84,6 +85,12 @@ Public Class AliquoteIVATests
                 Assert.Equal({"I.V.A. Esente N2", "0"}, {Read.Descrizione, Read.Aliquota.ToString("0", CultureInfo.InvariantCulture)})
                 Assert.Equal(Natura.N2, Read.FatturaPA_CodNatura)
                 Assert.Equal(N2, IVA.GetItemID(Natura.N2))
+
+                Assert.Equal("M75", IVA.GetItemCode(7.5D))
+                Dim Code = IVA.GetItemCode(4.5D)
+                Assert.Equal("4.5", Code)
+                Assert.Equal(Code, IVA.GetItemCode(4.5D))
+                Assert.Equal(1, IVA.Count("Aliquota = 4.5"))
             End Using
         Finally
             CultureInfo.CurrentCulture = Culture

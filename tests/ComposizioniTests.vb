@@ -57,6 +57,8 @@ Public Class ComposizioniTests
             Assert.Equal("Composizione X1", Composizioni.GetItem(X1).Descrizione)
             Assert.Equal(X1, Composizioni.GetItemID("X1", True))
             Assert.Equal(-1, Composizioni.GetItemID("", True))
+            Dim Y1 = Composizioni.GetItemID(" Y1", True)
+            Assert.Equal(Y1, Composizioni.GetItemID(" Y1", True))
 
             Dim Item = NewComposizione("NUOVA", "")
             Assert.Equal(Composizioni.CheckItemResult.DescrizioneObbligatoria, Composizioni.CheckItem(Item))

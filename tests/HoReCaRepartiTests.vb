@@ -69,7 +69,7 @@ Public Class HoReCaRepartiTests
 
             ' By description: created with no code, found again by the trimmed description.
             Assert.Equal(-1, Reparti.GetItemID(10, "", 8, 1, 2))
-            Dim Pizzeria = Reparti.GetItemID(10, "Pizzeria", 8, 1, 2)
+            Dim Pizzeria = Reparti.GetItemID(10, " Pizzeria", 8, 1, 2)
             Assert.Equal(Pizzeria, Reparti.GetItemID(10, " Pizzeria ", 8, 1, 2))
             Dim Read = Reparti.GetItem(Pizzeria)
             Assert.Equal({"", "Pizzeria", "2", "1"}, {Read.Codice, Read.Descrizione, Read.IDAliquotaIVAVendita.ToString, Read.IDAliquotaIVAMescita.ToString})

@@ -101,9 +101,6 @@ Public Class ImpExcelTests
             Map.Clear(71)
             Assert.Equal(0, Map.Count("IDImpExcelTestata = 71"))
             Assert.Equal(1, Map.Count("IDImpExcelTestata = 72"))
-            Assert.Equal("A", Map.GetItemCode(72, "CodArt"))
-        End Using
-        Using Map As New ImpExcelMapColonne(_DB.DBParams)
             Assert.Equal("B", Map.GetItemCode(72, "CodArt"))
             Assert.Equal(String.Empty, Map.GetItemCode(71, "Prezzo"))
         End Using

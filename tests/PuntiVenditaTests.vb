@@ -167,6 +167,7 @@ Public Class PuntiVenditaFirstStoreTests
             Assert.Equal(-1, PVs.GetItemID())
             PVs.AddItem(Aperto)
             Assert.Equal(Aperto.ID, PVs.GetItemID())
+            _DB.Exec("UPDATE PuntoVendita SET DataDisattivazione = @P0 WHERE IDPV = @P1", #2050-12-31#, Aperto.ID)
             Assert.Equal("NEW", PVs.GetItemCode())
         End Using
     End Sub
