@@ -249,9 +249,8 @@ Public Class Fornitori : Inherits AnagBaseItemWithIntIDAndStrCode
           .DataImportAnag = CType(Reader("DataImportAnag"), Date)
           .IDUnitaMisuraAcq = CType(Reader("IDUnitaMisuraAcq"), Integer)
           .FLPrezziCartone = CType(Reader("FLPrezziCartone"), Boolean)
-          ' FLVarArtInfo is not read from the row, so it is always empty after GetItem; an UpdItem
-          ' on an item loaded here sends an empty array for @FLVarArtInfo.
-          .FLVarArtInfo = New Byte() {}
+          ' A NULL FLVarArtInfo is read as an empty array.
+          .FLVarArtInfo = If(IsDBNull(Reader("FLVarArtInfo")), New Byte() {}, CType(Reader("FLVarArtInfo"), Byte()))
           .IDSchemaPagForn = CType(Reader("IDSchemaPagForn"), Integer)
           .Referente1_Nominativo = Reader("Referente1_Nominativo").ToString
           .Referente1_Titolo = Reader("Referente1_Titolo").ToString

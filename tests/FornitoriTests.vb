@@ -27,7 +27,7 @@ Public Class FornitoriTests
             With Acme
                 .CodPriorita = 3 : .IDSchemaPagForn = 12 : .DataImportAnag = #5/6/2023 10:20:30 AM#
                 .CodTipoFileDoc = CType(1, Base.Enumerati.Fornitore_TipoFileDoc) : .Referente3_IndEMail = "r3@acme.it"
-                .Nota = "consegne il lunedi" : .IsEstero = True
+                .Nota = "consegne il lunedi" : .IsEstero = True : .FLVarArtInfo = {1, 2, 3}
             End With
             Forn.AddItem(Acme)
             Forn.AddItem(Beta)
@@ -43,6 +43,7 @@ Public Class FornitoriTests
             Read.Descrizione = "Acme spa"
             Forn.UpdItem(Read)
             Assert.Equal("Acme spa", Forn.GetItem(Acme.ID).Descrizione)
+            Assert.Equal(New Byte() {1, 2, 3}, Forn.GetItem(Acme.ID).FLVarArtInfo)
             Acme.Descrizione = "stale"
             Assert.Throws(Of SqlException)(Sub() Forn.UpdItem(Acme))
             Assert.Throws(Of SqlException)(Sub() Forn.DelItem(Acme))
