@@ -102,7 +102,7 @@ Namespace Sydadex.DB.SqlServer
                     P = Cmd.Parameters.Add(SP.ParamNames(i), SqlDbType.Timestamp)
                     P.Direction = ParameterDirection.InputOutput
                 ElseIf String.Equals(SP.ParamNames(i), SP.IDFieldName, StringComparison.OrdinalIgnoreCase) Then
-                    P = Cmd.Parameters.Add(SP.ParamNames(i), SqlDbType.Int)
+                    P = Cmd.Parameters.Add(SP.ParamNames(i), SqlDbType.BigInt)
                     P.Direction = ParameterDirection.InputOutput
                 Else
                     P = Cmd.Parameters.AddWithValue(SP.ParamNames(i), Value)
