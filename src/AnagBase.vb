@@ -62,7 +62,7 @@ Public MustInherit Class AnagBase
 
     Public Sub New(DBParams As DB.SqlServer.MSSqlServer.DBParams, TableName As String, ViewName As String, ListPrimaryKey As String())
         _DBParams = DBParams
-        _DBConn = _MSSqlServer.OpenDBConn(_DBParams, 400, 120)
+        _DBConn = _MSSqlServer.OpenDBConn(_DBParams, _DefCommandTimeout, 120)
         _TableName = TableName
         _ViewName = ViewName
         _ListPrimaryKey = ListPrimaryKey

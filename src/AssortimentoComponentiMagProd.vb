@@ -63,8 +63,7 @@ Public Class AssortimentoComponentiMagProd : Implements IDisposable
 
     Public Sub New(ByVal DBParams As MSSqlServer.DBParams)
         ' Open DB connection
-        Dim msSql As New MSSqlServer
-        _DBConn = msSql.OpenDBConn(DBParams, 400, 120)
+        _DBConn = New MSSqlServer().OpenDBConn(DBParams, _DefCommandTimeout, 120)
     End Sub
 
     ' IDisposable

@@ -237,7 +237,7 @@ Public Class HoReCaCentriPrep
 	Public Sub New(ByVal DBParams As MSSqlServer.DBParams)
 
 		' The connection stays open for the whole life of the object.
-		_DBConn = New MSSqlServer().OpenDBConn(DBParams, 400, 120)
+		_DBConn = New MSSqlServer().OpenDBConn(DBParams, _DefCommandTimeout, 120)
 	End Sub
 
 	''' <summary>

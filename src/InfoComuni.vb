@@ -76,7 +76,7 @@ Public Class InfoComuni
                  ByVal Lingua As Sydadex.Base.Enumerati.Lingua)
     _Lingua = Lingua
     Dim FiltroLingua As String = String.Format("{0} = {1:D}", "CodLingua", _Lingua)
-    _DBConn = New Sydadex.DB.SqlServer.MSSqlServer().OpenDBConn(DBParams, 400, 120)
+    _DBConn = New Sydadex.DB.SqlServer.MSSqlServer().OpenDBConn(DBParams, _DefCommandTimeout, 120)
     _dtInfoComuni = Me.ItemList(New String() {"CodTipo", "Codice", "Descrizione"}, FiltroLingua)
   End Sub
 

@@ -318,9 +318,7 @@ Public Class LayoutEtichette
 #Region " IDisposable Support "
 
     Public Sub New(ByVal DBParams As MSSqlServer.DBParams)
-        Dim MSSqlServer As New MSSqlServer
-
-        _DBConn = MSSqlServer.OpenDBConn(DBParams, 400, 120)
+        _DBConn = New MSSqlServer().OpenDBConn(DBParams, _DefCommandTimeout, 120)
     End Sub
 
     Private disposedValue As Boolean ' Per rilevare chiamate ridondanti

@@ -60,10 +60,8 @@ Public Class LocStrings
 
     Public Sub New(ByVal DBParams As MSSqlServer.DBParams,
                    ByVal Lingua As Base.Enumerati.Lingua)
-        Dim MSSqlServer As New MSSqlServer
-
         _Lingua = Lingua
-        _DBConn = MSSqlServer.OpenDBConn(DBParams, _DefCommandTimeout)
+        _DBConn = New MSSqlServer().OpenDBConn(DBParams, _DefCommandTimeout)
         InitList()
     End Sub
 

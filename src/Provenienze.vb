@@ -38,8 +38,7 @@ Public Class Provenienze
   ''' <param name="DBParams">Parametri di connessione SqlServer</param>
   Sub New(ByVal DBParams As MSSqlServer.DBParams)
     'inizializza
-    Dim SqlSrv As New MSSqlServer
-    _DBConn = SqlSrv.OpenDBConn(DBParams, 400, 120)
+    _DBConn = New MSSqlServer().OpenDBConn(DBParams, _DefCommandTimeout, 120)
   End Sub
 
   ''' <summary>

@@ -195,10 +195,7 @@ Public Class RepartiStatPV
 
 
     Sub New(DBParams As MSSqlServer.DBParams)
-        Dim db As MSSqlServer
-
-        db = New MSSqlServer
-        _DBConn = db.OpenDBConn(DBParams, 400, 120)
+        _DBConn = New MSSqlServer().OpenDBConn(DBParams, _DefCommandTimeout, 120)
     End Sub
 
 #Region " IDisposable Support "

@@ -189,10 +189,7 @@ Public Class RepartiStatSede
 
 
     Sub New(DBParams As MSSqlServer.DBParams)
-        Dim db As MSSqlServer
-
-        db = New MSSqlServer
-        _DBConn = db.OpenDBConn(DBParams, 400, 120)
+        _DBConn = New MSSqlServer().OpenDBConn(DBParams, _DefCommandTimeout, 120)
     End Sub
 
 #Region " IDisposable Support "
