@@ -32,11 +32,11 @@ Public Class ImpExcelMapColonne
 #End Region
 
 	''' <summary>
-	''' Cache from CodInfoAnagExcel to CodColonna of the header _dtMapsID, filled by GetItemCode
+	''' Cache from CodInfoAnagExcel to CodColonna of the header _htMapsID, filled by GetItemCode
 	''' and dropped by Clear and AddItem.
 	''' </summary>
-	Private _dtMaps As Hashtable
-	Private _dtMapsID As Integer
+	Private _htMaps As Hashtable
+	Private _htMapsID As Integer
 
 	''' <summary>
 	''' Rows with an empty CodInfoAnagExcel are not loaded. An unknown code returns an empty
@@ -46,18 +46,18 @@ Public Class ImpExcelMapColonne
 		Dim strSQL As String
 		Dim objCol As Object
 
-		If _dtMaps Is Nothing OrElse _dtMapsID <> IDImpExcelTestata Then
+		If _htMaps Is Nothing OrElse _htMapsID <> IDImpExcelTestata Then
 			strSQL = String.Format("SELECT {0} FROM {1} WHERE {2} = {3} AND {4} <> ''", _
 								   String.Join(",", {"CodColonna", "CodInfoAnagExcel"}), _
 								   "ImpExcelMapColonna", _
 								   "IDImpExcelTestata", IDImpExcelTestata, _
 								   "CodInfoAnagExcel")
 
-			_dtMaps = New MSSqlServer().GetHashTable(strSQL, "CodInfoAnagExcel", "CodColonna", _DBConn)
-			_dtMapsID = IDImpExcelTestata
+			_htMaps = New MSSqlServer().GetHashTable(strSQL, "CodInfoAnagExcel", "CodColonna", _DBConn)
+			_htMapsID = IDImpExcelTestata
 		End If
 
-		objCol = _dtMaps(CodInfoAnagExcel)
+		objCol = _htMaps(CodInfoAnagExcel)
 
 		If Not (objCol Is Nothing) Then
 			Return objCol.ToString
@@ -77,14 +77,14 @@ Public Class ImpExcelMapColonne
 
 			objMap = New ImpExcelMapColonna
 
-			For Each up As DataRow In Items.Rows
+			For Each Row As DataRow In Items.Rows
 				objMap.SetDefault()
 				objMap.IDImpExcelTestata = IDImpExcelTestata
-				objMap.NomeColonna = up("NomeColonna").ToString
-				objMap.CodColonna = up("CodColonna").ToString
+				objMap.NomeColonna = Row("NomeColonna").ToString
+				objMap.CodColonna = Row("CodColonna").ToString
 				' Converted to Short, so a value above 32767 raises an OverflowException.
-				objMap.NumColonna = up("NumColonna")
-				objMap.CodInfoAnagExcel = up("CodInfoAnagExcel").ToString
+				objMap.NumColonna = Row("NumColonna")
+				objMap.CodInfoAnagExcel = Row("CodInfoAnagExcel").ToString
 				Me.AddItem(objMap)
 			Next
 		End If
@@ -101,7 +101,7 @@ Public Class ImpExcelMapColonne
 							   "IDImpExcelTestata", IDImpExcelTestata)
 
 		Call New MSSqlServer().ExecuteNonQuery(strSQL, _DBConn, 30)
-		_dtMaps = Nothing
+		_htMaps = Nothing
 	End Sub
 
 	Public Sub AddItem(ByRef Item As ImpExcelMapColonna)
@@ -116,7 +116,7 @@ Public Class ImpExcelMapColonne
 		Call New MSSqlServer().ExecStoredProcedure(objMSSQLStoredProc, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 
 		Item.TimeStamp = objMSSQLStoredProc.TimeStampFieldValue
-		_dtMaps = Nothing
+		_htMaps = Nothing
 	End Sub
 
 	Public Sub New(ByVal DBParams As MSSqlServer.DBParams)

@@ -11,7 +11,7 @@ Public Class LocStrings
 
     Private _DBConn As SqlClient.SqlConnection = Nothing
     Private ReadOnly _Lingua As Base.Enumerati.Lingua
-    Private _dtLocStrings As Hashtable = Nothing
+    Private _htLocStrings As Hashtable = Nothing
 
 #Region " Private "
 
@@ -27,7 +27,7 @@ Public Class LocStrings
                                "CodLingua", _
                                _Lingua)
 
-        _dtLocStrings = MSSqlServer.GetHashTable(SqlCmd, "Codice", "Testo", _DBConn)
+        _htLocStrings = MSSqlServer.GetHashTable(SqlCmd, "Codice", "Testo", _DBConn)
     End Sub
 
 #End Region
@@ -39,7 +39,7 @@ Public Class LocStrings
         Try
             ' A missing code makes the Hashtable return Nothing, and ToString then throws. The
             ' exception is logged and an empty string is used.
-            Text = _dtLocStrings(Codice).ToString
+            Text = _htLocStrings(Codice).ToString
         Catch ex As Exception
             Text = String.Empty
             Log.WriteLog(Log.LevelType.Errors, Log.LoggerType.Both, ex.Message, Nothing, Nothing)
@@ -77,8 +77,8 @@ Public Class LocStrings
                 _DBConn.Dispose()
                 _DBConn = Nothing
 
-                If _dtLocStrings IsNot Nothing Then
-                    _dtLocStrings = Nothing
+                If _htLocStrings IsNot Nothing Then
+                    _htLocStrings = Nothing
                 End If
             End If
         End If

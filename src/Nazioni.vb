@@ -10,7 +10,7 @@ Imports Sydadex.DB.SqlServer
 Public Class Nazioni
     Inherits AnagBase
 
-    Private ReadOnly _CashEnabled As Boolean
+    Private ReadOnly _CacheEnabled As Boolean
     Private _dtItems As DataTable = Nothing
 
     Public Overloads Function ItemList(Optional ByVal Fields() As String = Nothing,
@@ -21,7 +21,7 @@ Public Class Nazioni
 
         ' The cache keeps whatever the first call loaded. Fields, Filter and Sort of later
         ' calls are ignored, so a filtered first call limits every later lookup.
-        If _CashEnabled Then
+        If _CacheEnabled Then
 
             If _dtItems Is Nothing Then
                 _dtItems = MyBase.ItemList(Fields, Filter, Sort, PrimayKey, DataTableName)
@@ -38,7 +38,7 @@ Public Class Nazioni
 
     Public Function GetItemID(Sigla As String) As Int32
 
-        If _CashEnabled Then
+        If _CacheEnabled Then
 
             If _dtItems Is Nothing Then
                 _dtItems = ItemList()
@@ -77,7 +77,7 @@ Public Class Nazioni
 
     Public Function GetDescrizione(IDNazione As Int32) As String
 
-        If _CashEnabled Then
+        If _CacheEnabled Then
 
             If _dtItems Is Nothing Then
                 _dtItems = ItemList()
@@ -116,7 +116,7 @@ Public Class Nazioni
 
     Public Function GetSigla(IDNazione As Int32) As String
 
-        If _CashEnabled Then
+        If _CacheEnabled Then
 
             If _dtItems Is Nothing Then
                 _dtItems = ItemList()
@@ -157,7 +157,7 @@ Public Class Nazioni
                    Optional CashEnabled As Boolean = True)
         MyBase.New(DBParams, "Nazione", "Nazione", {"IDNazione"})
         ' Caching is fixed for the lifetime of the instance.
-        _CashEnabled = CashEnabled
+        _CacheEnabled = CashEnabled
     End Sub
 
 #End Region

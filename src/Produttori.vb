@@ -439,11 +439,11 @@ Public Class Produttori
         ' becomes AB''1. The lookup and a record created below both use the trimmed Codice.
         Dim sql As String = String.Format("SELECT {0} FROM {1} WHERE {2} = '{3}'", _
             "IDProduttore", "Produttore", "Codice", Codice.Replace("'", "''").Trim)
-        Dim deposito As Object = _MSSqlServer.ExecuteScalar(sql, _DBConn)
+        Dim ItemID As Object = _MSSqlServer.ExecuteScalar(sql, _DBConn)
         Dim IDProduttore As Integer = -1
         ' Nothing is treated as "no matching row", which leaves -1.
-        If Not (deposito Is Nothing) Then
-            IDProduttore = CType(deposito, Integer)
+        If Not (ItemID Is Nothing) Then
+            IDProduttore = CType(ItemID, Integer)
         End If
         If IDProduttore = -1 Then
             If MakeItem Then

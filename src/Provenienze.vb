@@ -103,22 +103,22 @@ Public Class Provenienze
     'carica 
     Dim Obj As Object = New MSSqlServer().ExecuteScalar(SQL, _DBConn)
     'se vuoto ritorna -1
-    Dim IDPay As Integer = -1
+    Dim ItemID As Integer = -1
     'se restituito qualcosa
-    If Obj IsNot Nothing Then IDPay = CInt(Obj)
+    If Obj IsNot Nothing Then ItemID = CInt(Obj)
     'se non trovato e richiesto creazione
-    If IDPay = -1 Then
+    If ItemID = -1 Then
       If MakeItem Then
         Dim Item As Provenienza
         Item.SetDefault()
         Item.Codice = Codice.Trim
         Item.Descrizione = "Provenienza " & Codice
         Call AddItem(Item)
-        IDPay = Item.ID
+        ItemID = Item.ID
       End If
     End If
     'ritorna
-    Return IDPay
+    Return ItemID
   End Function
 
   ''' <summary>
@@ -206,22 +206,22 @@ Public Class Provenienze
   ''' <returns>DataTable dell'estrazione</returns>
   Public Function ItemList(Optional ByVal Fields As String() = Nothing, Optional ByVal Filter As String = Nothing, Optional ByVal Sort As String = Nothing) As DataTable
     'prepara comando sql
-    Dim SelectFields As String = "SELECT {0} FROM {1}"
+    Dim SQL As String = "SELECT {0} FROM {1}"
     'se non passati campi di selezione, sceglie tutto
     If (Fields Is Nothing) OrElse (Fields.Length = 0) Then
-      SelectFields = String.Format(SelectFields, "*", "Provenienza")
+      SQL = String.Format(SQL, "*", "Provenienza")
     Else
-      SelectFields = String.Format(SelectFields, String.Join(",", Fields), "Provenienza")
+      SQL = String.Format(SQL, String.Join(",", Fields), "Provenienza")
     End If
     'gestisce eventuale filtro e ordinamento
     If Not String.IsNullOrEmpty(Filter) Then
-      SelectFields &= " WHERE " & Filter
+      SQL &= " WHERE " & Filter
     End If
     If Not String.IsNullOrEmpty(Sort) Then
-      SelectFields &= " ORDER BY " & Sort
+      SQL &= " ORDER BY " & Sort
     End If
     'ritorna data table, sulla base di passati filter e sort
-    Return New MSSqlServer().GetDataTable(SelectFields, _DBConn, "IDProvenienza", 360, Nothing)
+    Return New MSSqlServer().GetDataTable(SQL, _DBConn, "IDProvenienza", 360, Nothing)
   End Function
 
   ''' <summary>

@@ -7,14 +7,14 @@ Public Class RepartiStatPV
     Private _DBConn As SqlClient.SqlConnection = Nothing
 
     Private Function CheckUniqueItemCod(Codice As String, ItemID As Long, IDPV As Integer) As Boolean
-        Dim Filt As String
+        Dim SQL As String
         If ItemID = -1 Then
-            Filt = String.Format("SELECT COUNT(*) FROM {0} WHERE IDPV = {1} AND Codice = '{2}'", "RepartoStatPV", IDPV, Codice.Trim.Replace("'", "''"))
+            SQL = String.Format("SELECT COUNT(*) FROM {0} WHERE IDPV = {1} AND Codice = '{2}'", "RepartoStatPV", IDPV, Codice.Trim.Replace("'", "''"))
         Else
-            Filt = String.Format("SELECT COUNT(*) FROM {0} WHERE IDPV = {1} AND IDRepStatPV <> {2} AND Codice = '{3}'",
+            SQL = String.Format("SELECT COUNT(*) FROM {0} WHERE IDPV = {1} AND IDRepStatPV <> {2} AND Codice = '{3}'",
                                  "RepartoStatPV", IDPV, ItemID, Codice.Trim.Replace("'", "''"))
         End If
-        Return CInt(New MSSqlServer().ExecuteScalar(Filt, _DBConn)) = 0
+        Return CInt(New MSSqlServer().ExecuteScalar(SQL, _DBConn)) = 0
     End Function
 
 #Region "Property"

@@ -7,14 +7,14 @@ Public Class RepartiStatSede
     Private _DBConn As SqlClient.SqlConnection = Nothing
 
     Private Function CheckUniqueItemCod(Codice As String, ItemID As Integer) As Boolean
-        Dim Filt As String
+        Dim SQL As String
         If ItemID = -1 Then
-            Filt = String.Format("SELECT COUNT(*) FROM {0} WHERE Codice = '{1}'", "RepartoStatSede", Codice.Trim.Replace("'", "''"))
+            SQL = String.Format("SELECT COUNT(*) FROM {0} WHERE Codice = '{1}'", "RepartoStatSede", Codice.Trim.Replace("'", "''"))
         Else
-            Filt = String.Format("SELECT COUNT(*) FROM {0} WHERE IDRepStatSede <> {1} AND Codice = '{2}'",
+            SQL = String.Format("SELECT COUNT(*) FROM {0} WHERE IDRepStatSede <> {1} AND Codice = '{2}'",
                                  "RepartoStatSede", ItemID, Codice.Trim.Replace("'", "''"))
         End If
-        Return CInt(New MSSqlServer().ExecuteScalar(Filt, _DBConn)) = 0
+        Return CInt(New MSSqlServer().ExecuteScalar(SQL, _DBConn)) = 0
     End Function
 
 #Region "Property"

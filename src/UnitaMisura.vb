@@ -8,7 +8,7 @@ Public Class UnitaMisura
     ''' Holds one UnitaMisura row; call SetDefault before use, since the zeroed structure has ID
     ''' 0 and coefficient 0.
     ''' </summary>
-    Public Structure c
+    Public Structure UnitaMisura
         Public ID As Integer
         Public Codice As String
         Public Descrizione As String
@@ -73,7 +73,7 @@ Public Class UnitaMisura
         Return -1
     End Function
 
-    Public Function GetItem(IDUnitaMisura As Integer) As c
+    Public Function GetItem(IDUnitaMisura As Integer) As UnitaMisura
         Dim dr As SqlClient.SqlDataReader
 
         ' The ID is an Integer, so it goes into the text unquoted.
@@ -85,7 +85,7 @@ Public Class UnitaMisura
                                         CommandBehavior.SingleResult,
                                         360)
 
-        Dim ret As c = Nothing
+        Dim ret As UnitaMisura = Nothing
 
         ' Fills the not-found values first, so a missing row gives ID -1 and a coefficient of
         ' 1 instead of the structure's zeros.
