@@ -145,7 +145,7 @@ Public Class Classi
             Classe = New Classe
             Classe.SetDefault()
             Classe.IDCategoria = IDCategoria
-            Classe.Codice = Codice.ToString
+            Classe.Codice = Codice
             ' Example: Codice "07" with no Descrizione gives "Classe 07". IDRepartoCassa stays -1
             ' and Nota stays empty, and CheckItem is not called before the insert.
             Classe.Descrizione = If(String.IsNullOrEmpty(Descrizione), String.Format("Classe {0}", Codice), Descrizione)

@@ -223,19 +223,19 @@ Public Class ClientiFatt
                                              Item.IDAssortimentoArt, Item.IDSchemaPagClienteFatt, Item.IDClusterPrezzi, _
                                              Item.CodPrezzo, Item.ScontoPerc, _
                                              If(Item.SoloOrdini, 1, 0), If(Item.ExportListinoArt, 1, 0), _
-                                             CType(Item.FatturaPA_CodTipo, ClienteFatt_FatturaPA_Tipo).ToString("D"), Item.FatturaPA_IDNazione, _
+                                             Item.FatturaPA_CodTipo.ToString("D"), Item.FatturaPA_IDNazione, _
                                              Item.FatturaPA_Codice, _
-                                             CType(Item.FatturaPA_EsigibilitaIVA, ClienteFatt_FatturaPA_EsigibilitaIVA).ToString("D"), _
+                                             Item.FatturaPA_EsigibilitaIVA.ToString("D"), _
                                              Item.FatturaPA_IndirizzoPEC, If(Item.PortaleB2B_FLEnable, 1, 0), _
                                              Stringhe.Encode(Item.PortaleB2B_Password, "YOUR-STRING-CRYPT-KEY"), _
-                                             CType(Item.PortaleB2B_CodLingua, Lingua).ToString("D"), _
+                                             Item.PortaleB2B_CodLingua.ToString("D"), _
                                              Item.IDPrioritaOrdini, _
-                                             CType(Item.DocVendExport_CodTipo, ClienteFatt_TipoFileExportDocVend).ToString("D"), _
+                                             Item.DocVendExport_CodTipo.ToString("D"), _
                                              Item.DocVendExport_Path, _
                                              Item.DocVendExport_IDArtTipoCodAlt, _
                                              If(Item.PrezziNettoIVA, 1, 0), _
                                              If(Item.DocVendCreaNoteRif, 1, 0), _
-                                             CType(Item.CodTipoStampaDDT, ClienteFatt_TipoStampaDDT).ToString("D"), Item.InfoExport, Item.IDAgente, Item.NotaAllergie, _
+                                             Item.CodTipoStampaDDT.ToString("D"), Item.InfoExport, Item.IDAgente, Item.NotaAllergie, _
                                              Item.NotaDocVend, Item.Nota, _
                                              Nothing, -1
             }
@@ -249,7 +249,7 @@ Public Class ClientiFatt
         ' The copy is shallow, so putting "***" in one slot changes only the logged array and
         ' never the values already sent. If "@Portale_Password" is renamed in ParamNames,
         ' IndexOf returns -1 and this assignment throws.
-        Dim LogValues As Object() = CType(CType(SPParams.ParamValues, Object()).Clone, Object())
+        Dim LogValues As Object() = CType(SPParams.ParamValues.Clone, Object())
         LogValues(Array.IndexOf(SPParams.ParamNames, "@Portale_Password")) = "***"
 
         Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.BROKER, "ClientiFatt AddItem", _
@@ -299,19 +299,19 @@ Public Class ClientiFatt
                                              Item.IDAssortimentoArt, Item.IDSchemaPagClienteFatt, _
                                              Item.IDClusterPrezzi, Item.CodPrezzo, Item.ScontoPerc, _
                                              IIf(Item.SoloOrdini, 1, 0), IIf(Item.ExportListinoArt, 1, 0), _
-                                             CType(Item.FatturaPA_CodTipo, ClienteFatt_FatturaPA_Tipo).ToString("D"), Item.FatturaPA_IDNazione, _
+                                             Item.FatturaPA_CodTipo.ToString("D"), Item.FatturaPA_IDNazione, _
                                              Item.FatturaPA_Codice, _
-                                             CType(Item.FatturaPA_EsigibilitaIVA, ClienteFatt_FatturaPA_EsigibilitaIVA).ToString("D"), _
+                                             Item.FatturaPA_EsigibilitaIVA.ToString("D"), _
                                              Item.FatturaPA_IndirizzoPEC, If(Item.PortaleB2B_FLEnable, 1, 0), _
                                              Stringhe.Encode(Item.PortaleB2B_Password, "YOUR-STRING-CRYPT-KEY"), _
-                                             CType(Item.PortaleB2B_CodLingua, Lingua).ToString("D"), _
+                                             Item.PortaleB2B_CodLingua.ToString("D"), _
                                              Item.IDPrioritaOrdini, _
-                                             CType(Item.DocVendExport_CodTipo, ClienteFatt_TipoFileExportDocVend).ToString("D"), _
+                                             Item.DocVendExport_CodTipo.ToString("D"), _
                                              Item.DocVendExport_Path, _
                                              Item.DocVendExport_IDArtTipoCodAlt, _
                                              If(Item.PrezziNettoIVA, 1, 0), _
                                              If(Item.DocVendCreaNoteRif, 1, 0), _
-                                             CType(Item.CodTipoStampaDDT, ClienteFatt_TipoStampaDDT).ToString("D"), Item.InfoExport, Item.IDAgente, Item.NotaAllergie, _
+                                             Item.CodTipoStampaDDT.ToString("D"), Item.InfoExport, Item.IDAgente, Item.NotaAllergie, _
                                              Item.NotaDocVend, Item.Nota, _
                                              Item.TimeStamp, Nothing
                                              }
@@ -320,7 +320,7 @@ Public Class ClientiFatt
 
         Item.TimeStamp = SPParams.TimeStampFieldValue
 
-        Dim LogValues As Object() = CType(CType(SPParams.ParamValues, Object()).Clone, Object())
+        Dim LogValues As Object() = CType(SPParams.ParamValues.Clone, Object())
         ' Masks the password in the log copy only. The same IndexOf rule as in AddItem
         ' applies.
         LogValues(Array.IndexOf(SPParams.ParamNames, "@Portale_Password")) = "***"

@@ -97,10 +97,10 @@ Public Class ComponentiDiBa
                                         "@IDCompDistintaBase"}
             ' Enums are sent as their integer value in decimal text; a member with value 3
             ' goes as "3", not as its name.
-            .ParamValues = New Object() {CType(Item.CodTipo, Integer).ToString("D"), _
+            .ParamValues = New Object() {Item.CodTipo.ToString("D"), _
                                          Item.Codice, _
                                          Item.Descrizione, _
-                                         CType(Item.CodTipoUtilizzo, Integer).ToString("D"), _
+                                         Item.CodTipoUtilizzo.ToString("D"), _
                                          Item.PercScarto, _
                                          Nothing, _
                                          -1}
@@ -130,10 +130,10 @@ Public Class ComponentiDiBa
                                         "@OriginalTimeStampCol", _
                                         "@TimeStampCol"}
             .ParamValues = New Object() {Item.ID, _
-                                         CType(Item.CodTipo, Integer).ToString("D"), _
+                                         Item.CodTipo.ToString("D"), _
                                          Item.Codice, _
                                          Item.Descrizione, _
-                                         CType(Item.CodTipoUtilizzo, Integer).ToString("D"), _
+                                         Item.CodTipoUtilizzo.ToString("D"), _
                                          Item.PercScarto, _
                                          Item.TimeStamp, _
                                          Nothing}

@@ -101,7 +101,7 @@ Public Class HoReCaCentriPrep
 				objCentroPrepDB = New HoReCaCentroPrep
 				objCentroPrepDB.SetDefault()
 				objCentroPrepDB.IDPV = IDPV
-				objCentroPrepDB.Codice = Codice.ToString
+				objCentroPrepDB.Codice = Codice
 				If String.IsNullOrEmpty(Descrizione) Then
 					objCentroPrepDB.Descrizione = "Centro Preparazione " + Codice
 				Else

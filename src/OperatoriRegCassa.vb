@@ -42,7 +42,7 @@ Public Class OperatoriRegCassa
 		Item.ID = SPDB.IDFieldValue
 		Item.TimeStamp = SPDB.TimeStampFieldValue
 
-		Dim LogValues As Object() = CType(CType(SPDB.ParamValues, Object()).Clone(), Object())
+		Dim LogValues As Object() = CType(SPDB.ParamValues.Clone(), Object())
 		LogValues(3) = "***"
 
 		[Shared].Log.WriteSPLog([Shared].Log.LevelType.Debug, [Shared].Log.LoggerType.Default, "OperatoriRegCassa AddItem", SPDB.ParamNames, LogValues, Nothing)
@@ -70,7 +70,7 @@ Public Class OperatoriRegCassa
 
 		Item.TimeStamp = SPDB.TimeStampFieldValue
 
-		Dim LogValues As Object() = CType(CType(SPDB.ParamValues, Object()).Clone(), Object())
+		Dim LogValues As Object() = CType(SPDB.ParamValues.Clone(), Object())
 		LogValues(4) = "***"
 
 		[Shared].Log.WriteSPLog([Shared].Log.LevelType.Debug, [Shared].Log.LoggerType.Default, "OperatoriRegCassa UpdItem", SPDB.ParamNames, LogValues, Nothing)

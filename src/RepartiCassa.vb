@@ -203,7 +203,7 @@ Public Class RepartiCassa
             Dim newItem As RepartoCassa
 
             newItem.SetDefault()
-            newItem.Descrizione = String.Concat("Tabacchi")
+            newItem.Descrizione = "Tabacchi"
             newItem.IsTabacchi = True
             AddItem(newItem)
             res = newItem.ID
