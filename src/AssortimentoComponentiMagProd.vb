@@ -22,8 +22,7 @@ Public Class AssortimentoComponentiMagProd : Implements IDisposable
         ' Eseguo la uspGetAssortimentoCompMagProd
         sp.ParamNames = {"@IDMagProd"}
         sp.ParamValues = {IDMagProd}
-        Dim msSql As New MSSqlServer
-        ItemList = msSql.GetDataTable(sp, _DBConn, Nothing, Nothing, True, Nothing)
+        ItemList = New MSSqlServer().GetDataTable(sp, _DBConn, Nothing, Nothing, True, Nothing)
     End Function
 
     ''' <summary>
@@ -48,8 +47,7 @@ Public Class AssortimentoComponentiMagProd : Implements IDisposable
                                             IDUnitaMisura, _
                                             Data, _
                                             QtaDiffInv}
-            Dim msSql As New MSSqlServer
-            msSql.ExecStoredProcedure(sp, _DBConn, MSSqlServer.ReturnValueType.None, 360)
+            Call New MSSqlServer().ExecStoredProcedure(sp, _DBConn, MSSqlServer.ReturnValueType.None, 360)
         End If
     End Sub
 

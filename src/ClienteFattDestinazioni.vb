@@ -89,7 +89,6 @@ Public Class ClienteFattDestinazioni
     ''' <param name="IDPV">id del punto vendita</param>
     ''' <returns>TRUE se il PV non è già associato, altrimenti FALSE</returns>
     Private Function CheckIDPV(ByVal ID As Integer, ByVal IDPV As Integer) As Boolean
-        Dim NewData As Boolean
         Dim strSQL As String
         ' With ID -1 and IDPV 12 the query ends in "WHERE IDPV = 12". With ID 7 it also appends "
         ' AND IDClienteFattDest <> 7", so the destination's own row is not counted.
@@ -100,8 +99,7 @@ Public Class ClienteFattDestinazioni
                                If(ID = -1, String.Empty, String.Format(" AND {0} <> {1}", "IDClienteFattDest", ID)))
 
         ' True only when no other destination uses this IDPV.
-        NewData = (CInt(_MSSqlServer.ExecuteScalar(strSQL, _DBConn)) = 0)
-        Return NewData
+        Return (CInt(_MSSqlServer.ExecuteScalar(strSQL, _DBConn)) = 0)
     End Function
 
 #End Region

@@ -193,7 +193,6 @@ Public Class HoReCaCentriPrep
 							 Optional ByVal Filter As String = Nothing, _
 							 Optional ByVal Sort As String = Nothing) As DataTable
 		Dim strSQL As String
-		Dim objDT As DataTable
 
 		strSQL = "SELECT {0} FROM {1}"
 
@@ -209,9 +208,7 @@ Public Class HoReCaCentriPrep
 			strSQL = strSQL + " ORDER BY " + Sort
 		End If
 
-		objDT = New MSSQLServer().GetDataTable(strSQL, _DBConn, "IDHoReCaCentroPrep", 360, Nothing)
-
-		Return objDT
+		Return New MSSQLServer().GetDataTable(strSQL, _DBConn, "IDHoReCaCentroPrep", 360, Nothing)
 	End Function
 
 	''' <summary>

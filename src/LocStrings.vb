@@ -16,7 +16,6 @@ Public Class LocStrings
 #Region " Private "
 
     Private Sub InitList()
-        Dim MSSqlServer As New MSSqlServer
         Dim SqlCmd As String
 
         ' {4:D} writes the language enum as its number.
@@ -27,7 +26,7 @@ Public Class LocStrings
                                "CodLingua", _
                                _Lingua)
 
-        _htLocStrings = MSSqlServer.GetHashTable(SqlCmd, "Codice", "Testo", _DBConn)
+        _htLocStrings = New MSSqlServer().GetHashTable(SqlCmd, "Codice", "Testo", _DBConn)
     End Sub
 
 #End Region

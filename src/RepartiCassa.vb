@@ -93,9 +93,8 @@ Public Class RepartiCassa
 
     Public Sub AddItem(ByRef Item As RepartoCassa)
         Dim SP As MSSqlServer.SqlDBStoredProc
-        Dim SPName As String = "uspInsRepartoCassa"
 
-        SP = New MSSqlServer.SqlDBStoredProc(SPName, "@TimeStampCol", "@IDRepartoCassa")
+        SP = New MSSqlServer.SqlDBStoredProc("uspInsRepartoCassa", "@TimeStampCol", "@IDRepartoCassa")
         With SP
             .ParamNames = {"@Codice", "@Descrizione", "@AliquotaIVA", "@PercMargine", "@FLTabacchi", "@IDBancoBilancia", "@TimeStampCol", "@IDRepartoCassa"}
             .ParamValues = {Item.Codice, Item.Descrizione, Item.AliquotaIVA, Item.PercMargine, Item.IsTabacchi, Item.IDBancoBilancia, Nothing, Item.ID}
@@ -112,9 +111,8 @@ Public Class RepartiCassa
 
     Public Sub UpdItem(ByRef Item As RepartoCassa)
         Dim SP As MSSqlServer.SqlDBStoredProc
-        Dim SPName As String = "uspUpdRepartoCassa"
 
-        SP = New MSSqlServer.SqlDBStoredProc(SPName, "@TimeStampCol", Nothing)
+        SP = New MSSqlServer.SqlDBStoredProc("uspUpdRepartoCassa", "@TimeStampCol", Nothing)
         With SP
             .ParamNames = {"@IDRepartoCassa", "@Codice", "@Descrizione", "@AliquotaIVA", "@PercMargine", "@FLTabacchi",
                            "@IDBancoBilancia", "@OriginalTimeStampCol", "@TimeStampCol"}
@@ -132,9 +130,8 @@ Public Class RepartiCassa
 
     Public Sub DelItem(ByRef Item As RepartoCassa)
         Dim SP As MSSqlServer.SqlDBStoredProc
-        Dim SPName As String = "uspDelRepartoCassa"
 
-        SP = New MSSqlServer.SqlDBStoredProc(SPName, Nothing, Nothing)
+        SP = New MSSqlServer.SqlDBStoredProc("uspDelRepartoCassa", Nothing, Nothing)
         With SP
             .ParamNames = {"@IDRepartoCassa", "@TimeStampCol"}
             .ParamValues = {Item.ID, Item.TimeStamp}

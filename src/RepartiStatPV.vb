@@ -66,20 +66,18 @@ Public Class RepartiStatPV
 
     Public Sub AddItem(ByRef Item As RepartoStatPV)
         Dim SP As MSSqlServer.SqlDBStoredProc
-        Dim SPName As String = "uspInsRepStatPV"
 
         ' Add Log Entry
         Log.WriteLog(Log.LevelType.Info, Log.LoggerType.DB, String.Format("Insert Reparto Statistico PV: '{0} - {1}'", Item.Codice, Item.Descrizione), Nothing, Nothing)
 
-        SP = New MSSqlServer.SqlDBStoredProc(SPName, "@TimeStampCol", "@IDRepStatPV")
+        SP = New MSSqlServer.SqlDBStoredProc("uspInsRepStatPV", "@TimeStampCol", "@IDRepStatPV")
         With SP
             .ParamNames = {"@IDPV", "@IDRepStatSede", "@Codice", "@Descrizione", "@TimeStampCol", "@IDRepStatPV"}
             .ParamValues = {Item.IDPV, Item.IDRepStatSede, Item.Codice, Item.Descrizione, Nothing, Item.ID}
         End With
 
         ' execute stored procedure
-        Dim msdb As MSSqlServer = New MSSqlServer
-        Dim res As Integer = msdb.ExecStoredProcedure(SP, _DBConn, MSSqlServer.ReturnValueType.ExecResult, 360)
+        Call New MSSqlServer().ExecStoredProcedure(SP, _DBConn, MSSqlServer.ReturnValueType.ExecResult, 360)
 
         Item.ID = SP.IDFieldValue
         Item.TimeStamp = SP.TimeStampFieldValue
@@ -87,40 +85,36 @@ Public Class RepartiStatPV
 
     Public Sub UpdItem(ByRef Item As RepartoStatPV)
         Dim SP As MSSqlServer.SqlDBStoredProc
-        Dim SPName As String = "uspUpdRepStatPV"
 
         ' Add Log Entry
         Log.WriteLog(Log.LevelType.Info, Log.LoggerType.DB, String.Format("Update Reparto Statistico PV: '{0} - {1}'", Item.Codice, Item.Descrizione), Nothing, Nothing)
 
-        SP = New MSSqlServer.SqlDBStoredProc(SPName, "@TimeStampCol", Nothing)
+        SP = New MSSqlServer.SqlDBStoredProc("uspUpdRepStatPV", "@TimeStampCol", Nothing)
         With SP
             .ParamNames = {"@IDRepStatPV", "@IDPV", "@IDRepStatSede", "@Codice", "@Descrizione", "@OriginalTimeStampCol", "@TimeStampCol"}
             .ParamValues = {Item.ID, Item.IDPV, Item.IDRepStatSede, Item.Codice, Item.Descrizione, Item.TimeStamp, Nothing}
         End With
 
         ' execute stored procedure
-        Dim msdb As MSSqlServer = New MSSqlServer
-        Dim res As Integer = msdb.ExecStoredProcedure(SP, _DBConn, MSSqlServer.ReturnValueType.ExecResult, 360)
+        Call New MSSqlServer().ExecStoredProcedure(SP, _DBConn, MSSqlServer.ReturnValueType.ExecResult, 360)
 
         Item.TimeStamp = SP.TimeStampFieldValue
     End Sub
 
     Public Sub DelItem(ByRef Item As RepartoStatPV)
         Dim SP As MSSqlServer.SqlDBStoredProc
-        Dim SPName As String = "uspDelRepStatPV"
 
         ' Add Log Entry
         Log.WriteLog(Log.LevelType.Info, Log.LoggerType.DB, String.Format("Delete Reparto Statistico PV: '{0} - {1}'", Item.Codice, Item.Descrizione), Nothing, Nothing)
 
-        SP = New MSSqlServer.SqlDBStoredProc(SPName, Nothing, Nothing)
+        SP = New MSSqlServer.SqlDBStoredProc("uspDelRepStatPV", Nothing, Nothing)
         With SP
             .ParamNames = {"@IDRepStatPV", "@TimeStampCol"}
             .ParamValues = {Item.ID, Item.TimeStamp}
         End With
 
         ' execute stored procedure
-        Dim msdb As MSSqlServer = New MSSqlServer
-        Dim res As Integer = msdb.ExecStoredProcedure(SP, _DBConn, MSSqlServer.ReturnValueType.ExecResult, 360)
+        Call New MSSqlServer().ExecStoredProcedure(SP, _DBConn, MSSqlServer.ReturnValueType.ExecResult, 360)
     End Sub
 
     Public Function GetItemID(IDPV As Integer, Codice As String, Optional MakeItem As Boolean = False) As Long
@@ -172,7 +166,6 @@ Public Class RepartiStatPV
 
     Public Function ItemList(Optional Fields() As String = Nothing, Optional Filter As String = Nothing, Optional Sort As String = Nothing) As DataTable
         Dim SQL As String
-        Dim dt As DataTable
 
         ' costruisce query
         SQL = "SELECT {0} FROM {1}"
@@ -188,9 +181,7 @@ Public Class RepartiStatPV
             SQL = SQL & " ORDER BY " & Sort
         End If
 
-        dt = New MSSqlServer().GetDataTable(SQL, _DBConn, "IDRepStatPV", 360, Nothing)
-
-        Return dt
+        Return New MSSqlServer().GetDataTable(SQL, _DBConn, "IDRepStatPV", 360, Nothing)
     End Function
 
 

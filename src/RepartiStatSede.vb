@@ -60,20 +60,18 @@ Public Class RepartiStatSede
 
     Public Sub AddItem(ByRef Item As RepartoStatSede)
         Dim SP As MSSqlServer.SqlDBStoredProc
-        Dim SPName As String = "uspInsRepStatSede"
 
         ' Add Log Entry
         Log.WriteLog(Log.LevelType.Info, Log.LoggerType.DB, String.Format("Insert Reparto Statistico Sede: '{0} - {1}'", Item.Codice, Item.Descrizione), Nothing, Nothing)
 
-        SP = New MSSqlServer.SqlDBStoredProc(SPName, "@TimeStampCol", "@IDRepStatSede")
+        SP = New MSSqlServer.SqlDBStoredProc("uspInsRepStatSede", "@TimeStampCol", "@IDRepStatSede")
         With SP
             .ParamNames = {"@Codice", "@Descrizione", "@TimeStampCol", "@IDRepStatSede"}
             .ParamValues = {Item.Codice, Item.Descrizione, Nothing, Item.ID}
         End With
 
         ' execute stored procedure
-        Dim msdb As MSSqlServer = New MSSqlServer
-        Dim res As Integer = msdb.ExecStoredProcedure(SP, _DBConn, MSSqlServer.ReturnValueType.ExecResult, 360)
+        Call New MSSqlServer().ExecStoredProcedure(SP, _DBConn, MSSqlServer.ReturnValueType.ExecResult, 360)
 
         Item.ID = SP.IDFieldValue
         Item.TimeStamp = SP.TimeStampFieldValue
@@ -81,40 +79,36 @@ Public Class RepartiStatSede
 
     Public Sub UpdItem(ByRef Item As RepartoStatSede)
         Dim SP As MSSqlServer.SqlDBStoredProc
-        Dim SPName As String = "uspUpdRepStatSede"
 
         ' Add Log Entry
         Log.WriteLog(Log.LevelType.Info, Log.LoggerType.DB, String.Format("Update Reparto Statistico Sede: '{0} - {1}'", Item.Codice, Item.Descrizione), Nothing, Nothing)
 
-        SP = New MSSqlServer.SqlDBStoredProc(SPName, "@TimeStampCol", Nothing)
+        SP = New MSSqlServer.SqlDBStoredProc("uspUpdRepStatSede", "@TimeStampCol", Nothing)
         With SP
             .ParamNames = {"@IDRepStatSede", "@Codice", "@Descrizione", "@OriginalTimeStampCol", "@TimeStampCol"}
             .ParamValues = {Item.ID, Item.Codice, Item.Descrizione, Item.TimeStamp, Nothing}
         End With
 
         ' execute stored procedure
-        Dim msdb As MSSqlServer = New MSSqlServer
-        Dim res As Integer = msdb.ExecStoredProcedure(SP, _DBConn, MSSqlServer.ReturnValueType.ExecResult, 360)
+        Call New MSSqlServer().ExecStoredProcedure(SP, _DBConn, MSSqlServer.ReturnValueType.ExecResult, 360)
 
         Item.TimeStamp = SP.TimeStampFieldValue
     End Sub
 
     Public Sub DelItem(ByRef Item As RepartoStatSede)
         Dim SP As MSSqlServer.SqlDBStoredProc
-        Dim SPName As String = "uspDelRepStatSede"
 
         ' Add Log Entry
         Log.WriteLog(Log.LevelType.Info, Log.LoggerType.DB, String.Format("Delete Reparto Statistico Sede: '{0} - {1}'", Item.Codice, Item.Descrizione), Nothing, Nothing)
 
-        SP = New MSSqlServer.SqlDBStoredProc(SPName, Nothing, Nothing)
+        SP = New MSSqlServer.SqlDBStoredProc("uspDelRepStatSede", Nothing, Nothing)
         With SP
             .ParamNames = {"@IDRepStatSede", "@TimeStampCol"}
             .ParamValues = {Item.ID, Item.TimeStamp}
         End With
 
         ' execute stored procedure
-        Dim msdb As MSSqlServer = New MSSqlServer
-        Dim res As Integer = msdb.ExecStoredProcedure(SP, _DBConn, MSSqlServer.ReturnValueType.ExecResult, 360)
+        Call New MSSqlServer().ExecStoredProcedure(SP, _DBConn, MSSqlServer.ReturnValueType.ExecResult, 360)
     End Sub
 
     Public Function GetItemID(IDPV As Integer, Codice As String, Optional MakeItem As Boolean = False) As Integer
@@ -166,7 +160,6 @@ Public Class RepartiStatSede
 
     Public Function ItemList(Optional Fields() As String = Nothing, Optional Filter As String = Nothing, Optional Sort As String = Nothing) As DataTable
         Dim SQL As String
-        Dim dt As DataTable
 
         ' costruisce query
         SQL = "SELECT {0} FROM {1}"
@@ -182,9 +175,7 @@ Public Class RepartiStatSede
             SQL = SQL & " ORDER BY " & Sort
         End If
 
-        dt = New MSSqlServer().GetDataTable(SQL, _DBConn, "IDRepStatSede", 360, Nothing)
-
-        Return dt
+        Return New MSSqlServer().GetDataTable(SQL, _DBConn, "IDRepStatSede", 360, Nothing)
     End Function
 
 
