@@ -163,7 +163,7 @@ Public Class BanchiBilancia
         _MSSqlServer.ExecStoredProcedure(objParam, _DBConn, ReturnValueType.None, 360)
         Item.ID = CInt(objParam.IDFieldValue)
         Item.TimeStamp = objParam.TimeStampFieldValue
-		Log.WriteLog(Log.LevelType.INFO, Log.LoggerType.DATABASE, $"Insert Banco Bilancia: '{Item.Numero} - {Item.Descrizione}'", Nothing, Nothing)
+		Log.WriteLog(Log.LevelType.Info, Log.LoggerType.DATABASE, $"Insert Banco Bilancia: '{Item.Numero} - {Item.Descrizione}'", Nothing, Nothing)
 	End Sub
 
     Public Sub UpdItem(ByRef Item As BancoBilancia)
@@ -191,7 +191,7 @@ Public Class BanchiBilancia
         ' Replaced with the new value so a later update or delete on this same Item sends the
         ' current version.
         Item.TimeStamp = objParam.TimeStampFieldValue
-        Log.WriteLog(Log.LevelType.INFO, Log.LoggerType.DATABASE, $"Update Banco Bilancia: '{Item.Numero} - {Item.Descrizione}'", Nothing, Nothing)
+        Log.WriteLog(Log.LevelType.Info, Log.LoggerType.DATABASE, $"Update Banco Bilancia: '{Item.Numero} - {Item.Descrizione}'", Nothing, Nothing)
 	End Sub
 
     Public Sub DelItem(ByRef Item As BancoBilancia)
@@ -206,7 +206,7 @@ Public Class BanchiBilancia
                 Item.TimeStamp}
         End With
         _MSSqlServer.ExecStoredProcedure(objParam, _DBConn, ReturnValueType.None, 360)
-        Log.WriteLog(Log.LevelType.INFO, Log.LoggerType.DATABASE, $"Delete Banco Bilancia: '{Item.Numero} - {Item.Descrizione}'", Nothing, Nothing)
+        Log.WriteLog(Log.LevelType.Info, Log.LoggerType.DATABASE, $"Delete Banco Bilancia: '{Item.Numero} - {Item.Descrizione}'", Nothing, Nothing)
 	End Sub
 
     ''' <summary>

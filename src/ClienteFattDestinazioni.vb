@@ -210,7 +210,7 @@ Public Class ClienteFattDestinazioni
 		Item.TimeStamp = objParam.TimeStampFieldValue
 		' Logs every parameter name with the value as sent, which for the password is the encoded
 		' form.
-		Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.DATABASE, "ClienteFattDestinazioni AddItem", objParam.ParamNames, objParam.ParamValues, Nothing)
+		Log.WriteSPLog(Log.LevelType.Info, Log.LoggerType.DATABASE, "ClienteFattDestinazioni AddItem", objParam.ParamNames, objParam.ParamValues, Nothing)
 	End Sub
 
     Public Sub UpdItem(ByRef Item As ClienteFattDestinazione)
@@ -259,7 +259,7 @@ Public Class ClienteFattDestinazioni
         End With
         _MSSqlServer.ExecStoredProcedure(objParam, _DBConn, ReturnValueType.None, 360)
 		Item.TimeStamp = objParam.TimeStampFieldValue
-		Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.DATABASE, "ClienteFattDestinazioni UpdItem", objParam.ParamNames, objParam.ParamValues, Nothing)
+		Log.WriteSPLog(Log.LevelType.Info, Log.LoggerType.DATABASE, "ClienteFattDestinazioni UpdItem", objParam.ParamNames, objParam.ParamValues, Nothing)
 	End Sub
 
     Public Sub DelItem(ByRef Item As ClienteFattDestinazione)
@@ -270,7 +270,7 @@ Public Class ClienteFattDestinazioni
             .ParamValues = New Object() {Item.ID, Item.TimeStamp}
         End With
         _MSSqlServer.ExecStoredProcedure(objParam, _DBConn, ReturnValueType.None, 360)
-		Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.DATABASE, "ClienteFattDestinazioni DelItem", objParam.ParamNames, objParam.ParamValues, Nothing)
+		Log.WriteSPLog(Log.LevelType.Info, Log.LoggerType.DATABASE, "ClienteFattDestinazioni DelItem", objParam.ParamNames, objParam.ParamValues, Nothing)
 	End Sub
 
     ''' <summary>

@@ -240,7 +240,7 @@ Public Class ClientiFatt
                                              Nothing, -1
             }
 
-        _MSSqlServer.ExecStoredProcedure(SPParams, _DBConn, MSSqlServer.ReturnValueType.NONE, 360)
+        _MSSqlServer.ExecStoredProcedure(SPParams, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 
         ' The new ID and timestamp are written into the caller's structure through ByRef.
         Item.ID = SPParams.IDFieldValue
@@ -252,7 +252,7 @@ Public Class ClientiFatt
         Dim LogValues As Object() = CType(SPParams.ParamValues.Clone, Object())
         LogValues(Array.IndexOf(SPParams.ParamNames, "@Portale_Password")) = "***"
 
-        Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.BROKER, "ClientiFatt AddItem", _
+        Log.WriteSPLog(Log.LevelType.Info, Log.LoggerType.BROKER, "ClientiFatt AddItem", _
                        SPParams.ParamNames, LogValues, Nothing)
 
     End Sub
@@ -316,7 +316,7 @@ Public Class ClientiFatt
                                              Item.TimeStamp, Nothing
                                              }
 
-        _MSSqlServer.ExecStoredProcedure(SPParams, _DBConn, MSSqlServer.ReturnValueType.NONE, 360)
+        _MSSqlServer.ExecStoredProcedure(SPParams, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 
         Item.TimeStamp = SPParams.TimeStampFieldValue
 
@@ -325,7 +325,7 @@ Public Class ClientiFatt
         ' applies.
         LogValues(Array.IndexOf(SPParams.ParamNames, "@Portale_Password")) = "***"
 
-        Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.BROKER, "ClientiFatt UpdItem", _
+        Log.WriteSPLog(Log.LevelType.Info, Log.LoggerType.BROKER, "ClientiFatt UpdItem", _
                        SPParams.ParamNames, LogValues, Nothing)
 
     End Sub
@@ -344,9 +344,9 @@ Public Class ClientiFatt
                                             "@TimeStampCol"}
         SPParams.ParamValues = New Object() {Item.ID, Item.TimeStamp}
 
-        _MSSqlServer.ExecStoredProcedure(SPParams, _DBConn, MSSqlServer.ReturnValueType.NONE, 360)
+        _MSSqlServer.ExecStoredProcedure(SPParams, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 
-        Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.BROKER, "ClientiFatt DelItem", _
+        Log.WriteSPLog(Log.LevelType.Info, Log.LoggerType.BROKER, "ClientiFatt DelItem", _
                        SPParams.ParamNames, SPParams.ParamValues, Nothing)
 
     End Sub

@@ -206,7 +206,7 @@ Public Class FornPuntiVendita
         _MSSqlServer.ExecStoredProcedure(ItemSP, _DBConn, , 360)
         Item.ID = CType(ItemSP.IDFieldValue, Int64)
         Item.TimeStamp = ItemSP.TimeStampFieldValue
-        Sydadex.Shared.Log.WriteSPLog(Sydadex.Shared.Log.LevelType.DEBUG, , "FornPuntiVendita AddItem", ItemSP.ParamNames, ItemSP.ParamValues)
+        Sydadex.Shared.Log.WriteSPLog(Sydadex.Shared.Log.LevelType.Debug, , "FornPuntiVendita AddItem", ItemSP.ParamNames, ItemSP.ParamValues)
     End Sub
 
     Public Sub UpdItem(ByRef Item As FornPuntoVendita)
@@ -225,7 +225,7 @@ Public Class FornPuntiVendita
 
         _MSSqlServer.ExecStoredProcedure(ItemSP, _DBConn, , 360)
         Item.TimeStamp = ItemSP.TimeStampFieldValue
-        Sydadex.Shared.Log.WriteSPLog(Sydadex.Shared.Log.LevelType.DEBUG, , "FornPuntiVendita UpdItem", ItemSP.ParamNames, ItemSP.ParamValues)
+        Sydadex.Shared.Log.WriteSPLog(Sydadex.Shared.Log.LevelType.Debug, , "FornPuntiVendita UpdItem", ItemSP.ParamNames, ItemSP.ParamValues)
     End Sub
 
     Public Sub DelItem(ByRef Item As FornPuntoVendita)
@@ -237,7 +237,7 @@ Public Class FornPuntiVendita
         End With
 
         _MSSqlServer.ExecStoredProcedure(ItemSP, _DBConn, , 360)
-        Sydadex.Shared.Log.WriteSPLog(Sydadex.Shared.Log.LevelType.DEBUG, , "FornPuntiVendita DelItem", ItemSP.ParamNames, ItemSP.ParamValues)
+        Sydadex.Shared.Log.WriteSPLog(Sydadex.Shared.Log.LevelType.Debug, , "FornPuntiVendita DelItem", ItemSP.ParamNames, ItemSP.ParamValues)
     End Sub
 
 #End Region
@@ -402,7 +402,7 @@ Public Class GruppiArticoli
         _MSSqlServer.ExecStoredProcedure(ItemSP, _DBConn, , 360)
         Item.ID = CType(ItemSP.IDFieldValue, Int32)
         Item.TimeStamp = ItemSP.TimeStampFieldValue
-        Sydadex.Shared.Log.WriteSPLog(Sydadex.Shared.Log.LevelType.DEBUG, , "GruppiArticoli AddItem", ItemSP.ParamNames, ItemSP.ParamValues)
+        Sydadex.Shared.Log.WriteSPLog(Sydadex.Shared.Log.LevelType.Debug, , "GruppiArticoli AddItem", ItemSP.ParamNames, ItemSP.ParamValues)
     End Sub
 
     Public Sub UpdItem(ByRef Item As GruppoArticoli)
@@ -415,7 +415,7 @@ Public Class GruppiArticoli
 
         _MSSqlServer.ExecStoredProcedure(ItemSP, _DBConn, , 360)
         Item.TimeStamp = ItemSP.TimeStampFieldValue
-        Sydadex.Shared.Log.WriteSPLog(Sydadex.Shared.Log.LevelType.DEBUG, , "GruppiArticoli UpdItem", ItemSP.ParamNames, ItemSP.ParamValues)
+        Sydadex.Shared.Log.WriteSPLog(Sydadex.Shared.Log.LevelType.Debug, , "GruppiArticoli UpdItem", ItemSP.ParamNames, ItemSP.ParamValues)
     End Sub
 
     Public Sub DelItem(ByRef Item As GruppoArticoli)
@@ -427,7 +427,7 @@ Public Class GruppiArticoli
         End With
 
         _MSSqlServer.ExecStoredProcedure(ItemSP, _DBConn, , 360)
-        Sydadex.Shared.Log.WriteSPLog(Sydadex.Shared.Log.LevelType.DEBUG, , "GruppiArticoli DelItem", ItemSP.ParamNames, ItemSP.ParamValues)
+        Sydadex.Shared.Log.WriteSPLog(Sydadex.Shared.Log.LevelType.Debug, , "GruppiArticoli DelItem", ItemSP.ParamNames, ItemSP.ParamValues)
     End Sub
 
 #End Region

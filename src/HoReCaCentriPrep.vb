@@ -145,42 +145,42 @@ Public Class HoReCaCentriPrep
 	''' ByRef so the new ID and timestamp come back to the caller.
 	''' </summary>
 	Public Sub AddItem(ByRef Item As HoReCaCentroPrep)
-		Dim objMSSQLStoredProc As MSSQLServer.SqlDBStoredProc
+		Dim objMSSQLStoredProc As MSSqlServer.SqlDBStoredProc
 
-		objMSSQLStoredProc = New MSSQLServer.SqlDBStoredProc("uspInsHoReCaCentroPrep",
+		objMSSQLStoredProc = New MSSqlServer.SqlDBStoredProc("uspInsHoReCaCentroPrep",
 															 "@TimeStampCol",
 															 "@IDHoReCaCentroPrep")
 		objMSSQLStoredProc.ParamNames = {"@IDPV", "@Codice", "@Descrizione", "@TimeStampCol", "@IDHoReCaCentroPrep"}
 		objMSSQLStoredProc.ParamValues = {Item.IDPV, Item.Codice, Item.Descrizione, Nothing, -1}
 
-		Call New MSSQLServer().ExecStoredProcedure(objMSSQLStoredProc, _DBConn, MSSqlServer.ReturnValueType.None, 360)
+		Call New MSSqlServer().ExecStoredProcedure(objMSSQLStoredProc, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 
 		Item.ID = objMSSQLStoredProc.IDFieldValue
 		Item.TimeStamp = objMSSQLStoredProc.TimeStampFieldValue
 	End Sub
 
 	Public Sub UpdItem(ByRef Item As HoReCaCentroPrep)
-		Dim objMSSQLStoredProc As MSSQLServer.SqlDBStoredProc
+		Dim objMSSQLStoredProc As MSSqlServer.SqlDBStoredProc
 
-		objMSSQLStoredProc = New MSSQLServer.SqlDBStoredProc("uspUpdHoReCaCentroPrep",
+		objMSSQLStoredProc = New MSSqlServer.SqlDBStoredProc("uspUpdHoReCaCentroPrep",
 															 "@TimeStampCol",
 															 Nothing)
 		objMSSQLStoredProc.ParamNames = {"@IDHoReCaCentroPrep", "@IDPV", "@Codice", "@Descrizione", "@OriginalTimeStampCol", "@TimeStampCol"}
 		objMSSQLStoredProc.ParamValues = {Item.ID, Item.IDPV, Item.Codice, Item.Descrizione, Item.TimeStamp, Nothing}
 
-		Call New MSSQLServer().ExecStoredProcedure(objMSSQLStoredProc, _DBConn, MSSqlServer.ReturnValueType.None, 360)
+		Call New MSSqlServer().ExecStoredProcedure(objMSSQLStoredProc, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 
 		Item.TimeStamp = objMSSQLStoredProc.TimeStampFieldValue
 	End Sub
 
 	Public Sub DelItem(ByRef Item As HoReCaCentroPrep)
-		Dim objMSSQLStoredProc As MSSQLServer.SqlDBStoredProc
+		Dim objMSSQLStoredProc As MSSqlServer.SqlDBStoredProc
 
-		objMSSQLStoredProc = New MSSQLServer.SqlDBStoredProc("uspDelHoReCaCentroPrep", Nothing, Nothing)
+		objMSSQLStoredProc = New MSSqlServer.SqlDBStoredProc("uspDelHoReCaCentroPrep", Nothing, Nothing)
 		objMSSQLStoredProc.ParamNames = {"@IDHoReCaCentroPrep", "@TimeStampCol"}
 		objMSSQLStoredProc.ParamValues = {Item.ID, Item.TimeStamp}
 
-		Call New MSSQLServer().ExecStoredProcedure(objMSSQLStoredProc, _DBConn, MSSqlServer.ReturnValueType.None, 360)
+		Call New MSSqlServer().ExecStoredProcedure(objMSSQLStoredProc, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 	End Sub
 
 	''' <summary>
@@ -208,7 +208,7 @@ Public Class HoReCaCentriPrep
 			strSQL = strSQL + " ORDER BY " + Sort
 		End If
 
-		Return New MSSQLServer().GetDataTable(strSQL, _DBConn, "IDHoReCaCentroPrep", 360, Nothing)
+		Return New MSSqlServer().GetDataTable(strSQL, _DBConn, "IDHoReCaCentroPrep", 360, Nothing)
 	End Function
 
 	''' <summary>
@@ -257,7 +257,7 @@ Public Class HoReCaCentriPrep
 	Public Sub Dispose() Implements IDisposable.Dispose
 		' Non modificare questo codice. Inserisci il codice di pulitura in Dispose(disposing As Boolean).
 		Dispose(disposing:=True)
-		GC.SuppressFinalize(me)
+		GC.SuppressFinalize(Me)
 	End Sub
 
 End Class

@@ -133,7 +133,7 @@ Public Class HoReCaReparti
 				 "IDPV", IDPV, _
 				 "Codice", Replace(Codice, "'", "''"))
 
-		objItemID = New MSSQLServer().ExecuteScalar(strSQL, _DBConn)
+		objItemID = New MSSqlServer().ExecuteScalar(strSQL, _DBConn)
 
 		If Not (objItemID Is Nothing) Then
 			Return CInt(objItemID)
@@ -301,9 +301,9 @@ Public Class HoReCaReparti
 	''' by position, so a new parameter must go into both arrays at the same index.
 	''' </summary>
 	Public Sub AddItem(ByRef Item As HoReCaReparto)
-		Dim objMSSQLStoredProc As MSSQLServer.SqlDBStoredProc
+		Dim objMSSQLStoredProc As MSSqlServer.SqlDBStoredProc
 
-		objMSSQLStoredProc = New MSSQLServer.SqlDBStoredProc("uspInsHoReCaReparto", _
+		objMSSQLStoredProc = New MSSqlServer.SqlDBStoredProc("uspInsHoReCaReparto", _
 															 "@TimeStampCol", _
 															 "@IDHoReCaReparto")
 		objMSSQLStoredProc.ParamNames = {"@IDPV", "@IDRepartoCassa", "@Codice", "@Descrizione",
@@ -321,16 +321,16 @@ Public Class HoReCaReparti
 										   Item.TastoFontFLPredefinito, Item.TastoFontSize, Item.TastoFontName, Item.TastoFontFLGrassetto,
 										   Nothing, -1}
 
-		Call New MSSQLServer().ExecStoredProcedure(objMSSQLStoredProc, _DBConn, MSSqlServer.ReturnValueType.None, 360)
+		Call New MSSqlServer().ExecStoredProcedure(objMSSQLStoredProc, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 
 		Item.ID = objMSSQLStoredProc.IDFieldValue
 		Item.TimeStamp = objMSSQLStoredProc.TimeStampFieldValue
 	End Sub
 
 	Public Sub UpdItem(ByRef Item As HoReCaReparto)
-		Dim objMSSQLStoredProc As MSSQLServer.SqlDBStoredProc
+		Dim objMSSQLStoredProc As MSSqlServer.SqlDBStoredProc
 
-		objMSSQLStoredProc = New MSSQLServer.SqlDBStoredProc("uspUpdHoReCaReparto", _
+		objMSSQLStoredProc = New MSSqlServer.SqlDBStoredProc("uspUpdHoReCaReparto", _
 															 "@TimeStampCol", _
 															 Nothing)
 		objMSSQLStoredProc.ParamNames = {"@IDHoReCaReparto", "@IDPV", "@IDRepartoCassa", "@Codice", "@Descrizione",
@@ -348,7 +348,7 @@ Public Class HoReCaReparti
 										   Item.TastoFontFLPredefinito, Item.TastoFontSize, Item.TastoFontName, Item.TastoFontFLGrassetto,
 										   Item.TimeStamp, Nothing}
 
-		Call New MSSQLServer().ExecStoredProcedure(objMSSQLStoredProc, _DBConn, MSSqlServer.ReturnValueType.None, 360)
+		Call New MSSqlServer().ExecStoredProcedure(objMSSQLStoredProc, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 
 		Item.TimeStamp = objMSSQLStoredProc.TimeStampFieldValue
 	End Sub
@@ -357,15 +357,15 @@ Public Class HoReCaReparti
 	''' Sends the ID together with the last known timestamp.
 	''' </summary>
 	Public Sub DelItem(ByRef Item As HoReCaReparto)
-		Dim objMSSQLStoredProc As MSSQLServer.SqlDBStoredProc
+		Dim objMSSQLStoredProc As MSSqlServer.SqlDBStoredProc
 
-		objMSSQLStoredProc = New MSSQLServer.SqlDBStoredProc("uspDelHoReCaReparto", _
+		objMSSQLStoredProc = New MSSqlServer.SqlDBStoredProc("uspDelHoReCaReparto", _
 															 Nothing, _
 															 Nothing)
 		objMSSQLStoredProc.ParamNames = {"@IDHoReCaReparto", "@TimeStampCol"}
 		objMSSQLStoredProc.ParamValues = {Item.ID, Item.TimeStamp}
 
-		Call New MSSQLServer().ExecStoredProcedure(objMSSQLStoredProc, _DBConn, MSSqlServer.ReturnValueType.None, 360)
+		Call New MSSqlServer().ExecStoredProcedure(objMSSQLStoredProc, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 	End Sub
 
 	''' <summary>

@@ -22,7 +22,7 @@ Public Class ImpExcelAnagInfo
 
 	Public Sub New(ByVal DBParams As MSSqlServer.DBParams)
 
-		MyBase.new(DBParams, "ImpExcelAnagInfo", "ImpExcelAnagInfo", Nothing)
+		MyBase.New(DBParams, "ImpExcelAnagInfo", "ImpExcelAnagInfo", Nothing)
 	End Sub
 
 End Class

@@ -121,6 +121,6 @@ Public Class ImpExcelMapColonne
 
 	Public Sub New(ByVal DBParams As MSSqlServer.DBParams)
 
-		MyBase.new(DBParams, "ImpExcelMapColonna", "ImpExcelMapColonna", {"CodColonna"})
+		MyBase.New(DBParams, "ImpExcelMapColonna", "ImpExcelMapColonna", {"CodColonna"})
 	End Sub
    End Class

@@ -180,7 +180,7 @@ Public Class RegsCassa
 		' the caller's item.
 		Item.ID = CType(SPData.IDFieldValue, Integer)
 		Item.TimeStamp = SPData.TimeStampFieldValue
-		Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.DB, "RegsCassa AddItem", _
+		Log.WriteSPLog(Log.LevelType.Info, Log.LoggerType.DB, "RegsCassa AddItem", _
 				SPData.ParamNames, SPData.ParamValues)
 	End Sub
 
@@ -214,7 +214,7 @@ Public Class RegsCassa
 		' Keeping the returned timestamp lets the next UpdItem or DelItem on this item send the
 		' current value.
 		Item.TimeStamp = SPData.TimeStampFieldValue
-		Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.DB, "RegsCassa UpdItem", _
+		Log.WriteSPLog(Log.LevelType.Info, Log.LoggerType.DB, "RegsCassa UpdItem", _
 				SPData.ParamNames, SPData.ParamValues)
 	End Sub
 
@@ -232,7 +232,7 @@ Public Class RegsCassa
 		'Execute
 		_MSSqlServer.ExecStoredProcedure(SPData, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 
-		Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.DB, "RegsCassa DelItem", _
+		Log.WriteSPLog(Log.LevelType.Info, Log.LoggerType.DB, "RegsCassa DelItem", _
 				SPData.ParamNames, SPData.ParamValues)
 	End Sub
 

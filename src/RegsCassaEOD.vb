@@ -114,7 +114,7 @@ Public Class RegsCassaEOD
 		' The output parameters give the new ID and timestamp back to the caller's item.
 		Item.ID = CType(SPData.IDFieldValue, Long)
 		Item.TimeStamp = SPData.TimeStampFieldValue
-		Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.DB, "RegsCassaEOD AddItem", _
+		Log.WriteSPLog(Log.LevelType.Info, Log.LoggerType.DB, "RegsCassaEOD AddItem", _
 				SPData.ParamNames, SPData.ParamValues)
 	End Sub
 
@@ -149,7 +149,7 @@ Public Class RegsCassaEOD
 		_MSSqlServer.ExecStoredProcedure(SPData, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 
 		Item.TimeStamp = SPData.TimeStampFieldValue
-		Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.DB, "RegsCassaEOD UpdItem", _
+		Log.WriteSPLog(Log.LevelType.Info, Log.LoggerType.DB, "RegsCassaEOD UpdItem", _
 				SPData.ParamNames, SPData.ParamValues)
 	End Sub
 

@@ -152,7 +152,7 @@ Public Class TendersRegCassa
 
 		Item.ID = CType(SPData.IDFieldValue, Integer)
 		Item.TimeStamp = SPData.TimeStampFieldValue
-		Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.DB, "TendersRegCassa AddItem", _
+		Log.WriteSPLog(Log.LevelType.Info, Log.LoggerType.DB, "TendersRegCassa AddItem", _
 				SPData.ParamNames, SPData.ParamValues)
 	End Sub
 
@@ -171,7 +171,7 @@ Public Class TendersRegCassa
 		_MSSqlServer.ExecStoredProcedure(SPData, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 
 		Item.TimeStamp = SPData.TimeStampFieldValue
-		Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.DB, "TendersRegCassa UpdItem", _
+		Log.WriteSPLog(Log.LevelType.Info, Log.LoggerType.DB, "TendersRegCassa UpdItem", _
 				SPData.ParamNames, SPData.ParamValues)
 	End Sub
 
@@ -189,7 +189,7 @@ Public Class TendersRegCassa
 		'Execute
 		_MSSqlServer.ExecStoredProcedure(SPData, _DBConn, MSSqlServer.ReturnValueType.None, 360)
 
-		Log.WriteSPLog(Log.LevelType.INFO, Log.LoggerType.DB, "TendersRegCassa DelItem", _
+		Log.WriteSPLog(Log.LevelType.Info, Log.LoggerType.DB, "TendersRegCassa DelItem", _
 				SPData.ParamNames, SPData.ParamValues)
 	End Sub
 
