@@ -5,7 +5,7 @@ Public Class Agenti
 
   Inherits AnagBaseItemWithIntIDAndStrCode
 
-#Region "Contants"
+#Region "Constants"
 
   Private Const EntityName As String = "Agente"
 

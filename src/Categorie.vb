@@ -7,7 +7,7 @@ Public Class Categorie
 
   Inherits AnagBaseItemWithIntIDAndStrCode
 
-#Region "Contants"
+#Region "Constants"
 
   Private Const EntityName As String = "Categoria"
 

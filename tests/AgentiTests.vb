@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' The Agenti job end to end, and the generic calls that every class inherits from the AnagBase
+''' Agenti end to end, and the generic calls that every class inherits from the AnagBase
 ''' classes, tested once through Agenti.
 ''' </summary>
 Public Class AgentiTests
@@ -24,21 +24,21 @@ Public Class AgentiTests
     <Fact>
     Public Sub KeepsAgents()
         Using Agenti As New Agenti(_DB.DBParams)
-            Dim Rossi = NewAgente("JOB-ROSSI", "Mario Rossi"), Bianchi = NewAgente("JOB-BIANCHI", "Anna Bianchi")
+            Dim Rossi = NewAgente("ROSSI", "Mario Rossi"), Bianchi = NewAgente("BIANCHI", "Anna Bianchi")
             Rossi.Nota = "zona nord"
             Agenti.AddItem(Rossi)
             Agenti.AddItem(Bianchi)
             Assert.True(Rossi.ID > 0 AndAlso Bianchi.ID > Rossi.ID)
 
             Dim Read = Agenti.GetItem(Rossi.ID)
-            Assert.Equal({"JOB-ROSSI", "Mario Rossi", "zona nord"}, {Read.Codice, Read.Descrizione, Read.Nota})
+            Assert.Equal({"ROSSI", "Mario Rossi", "zona nord"}, {Read.Codice, Read.Descrizione, Read.Nota})
             Assert.Equal(0, Read.NumCliFatt)
 
             Read.Descrizione = "Mario Rossi Nord"
             Agenti.UpdItem(Read)
             Assert.Equal("Mario Rossi Nord", Agenti.GetItem(Rossi.ID).Descrizione)
 
-            Dim Duplicate = NewAgente("JOB-BIANCHI", "Altro")
+            Dim Duplicate = NewAgente("BIANCHI", "Altro")
             Assert.Equal(Agenti.CheckItemResult.CodiceNonUnivoco, Agenti.CheckItem(Duplicate))
             Assert.Equal(Agenti.CheckItemResult.OK, Agenti.CheckItem(Read))
             Read.Descrizione = String.Empty

@@ -3,7 +3,7 @@ Imports System.Globalization
 Imports Natura = Sydadex.Base.Enumerati.AliquoteIVA_FatturaPA_Natura
 Imports R = Sydadex.Anag.AliquoteIVA.CheckItemResult
 
-''' <summary>The AliquoteIVA job: VAT rates, their lookups by rate, code and nature, the default rate.</summary>
+''' <summary>AliquoteIVA: VAT rates, their lookups by rate, code and nature, the default rate.</summary>
 Public Class AliquoteIVATests
     Implements IClassFixture(Of StandInFixture)
 

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' The BanchiBilancia job end to end: scale counters keyed by number, the look-up that creates
+''' BanchiBilancia end to end: scale counters keyed by number, the look-up that creates
 ''' a missing one, and the rules of CheckItem.
 ''' </summary>
 Public Class BanchiBilanciaTests

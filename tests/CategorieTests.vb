@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports Stato = Sydadex.Base.Enumerati.Articolo_CodStato
 Imports R = Sydadex.Anag.Categorie.CheckItemResult
 
-''' <summary>The Categorie job: categories, their lookups that create when missing, and the lists by department.</summary>
+''' <summary>Categorie: categories, their lookups that create when missing, and the lists by department.</summary>
 Public Class CategorieTests
     Implements IClassFixture(Of StandInFixture)
 

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports RC = Sydadex.Anag.Classi.CheckItemResult
 Imports RS = Sydadex.Anag.SottoClassi.CheckItemResult
 
-''' <summary>The Classi and SottoClassi jobs: classes within a category, subclasses within a class.</summary>
+''' <summary>Classi and SottoClassi: classes within a category, subclasses within a class.</summary>
 Public Class ClassiTests
     Implements IClassFixture(Of StandInFixture)
 

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' The ClienteFattDestinazioni job end to end (with the portal password stored encoded), its CheckItem
+''' ClienteFattDestinazioni end to end (with the portal password stored encoded), its CheckItem
 ''' rules and the stale row version check of its procedures.
 ''' </summary>
 Public Class ClienteFattDestinazioniTests

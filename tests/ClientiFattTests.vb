@@ -5,7 +5,7 @@ Imports Sydadex.[Shared]
 Imports R = Sydadex.Base.Enumerati.ClientiFatt_CheckItemResult
 
 ''' <summary>
-''' The ClientiFatt job end to end (view fields, lookups by VAT number and fiscal code, the direct
+''' ClientiFatt end to end (view fields, lookups by VAT number and fiscal code, the direct
 ''' single-column updates), its CheckItem rules, and the portal password kept encoded and out of the log.
 ''' </summary>
 <Collection("Log.FilePath")>
@@ -166,8 +166,8 @@ Public Class ClientiFattTests
                 Assert.Equal("Segreta-2", Cli.GetItem(C.ID).PortaleB2B_Password)
 
                 Dim Lines = File.ReadAllLines(LogFile)
-                For Each Job In {"ClientiFatt AddItem", "ClientiFatt UpdItem"}
-                    Assert.Contains(Lines, Function(L) L.Contains(Job) AndAlso L.Contains("@Portale_Password='***'") AndAlso L.Contains("PW-1"))
+                For Each Description In {"ClientiFatt AddItem", "ClientiFatt UpdItem"}
+                    Assert.Contains(Lines, Function(L) L.Contains(Description) AndAlso L.Contains("@Portale_Password='***'") AndAlso L.Contains("PW-1"))
                 Next
                 Assert.DoesNotContain(Lines, Function(L) L.Contains("Segreta") OrElse L.Contains(Stored))
             End Using

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' The ClusterPrezzi job end to end with the lookup of the default cluster (its own database, because
+''' ClusterPrezzi end to end with the lookup of the default cluster (its own database, because
 ''' GetItemID counts every cluster), and the inherited integer-code calls of PrioritaOrdini.
 ''' </summary>
 Public Class ClusterPrezziTests

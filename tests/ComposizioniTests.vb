@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' The Composizioni job end to end: compositions by code, the look-up that creates a missing
+''' Composizioni end to end: compositions by code, the look-up that creates a missing
 ''' one, and the rules of CheckItem.
 ''' </summary>
 Public Class ComposizioniTests

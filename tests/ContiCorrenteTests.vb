@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' The ContiCorrente job end to end (an update followed by a delete of the same item), its CheckItem
+''' ContiCorrente end to end (an update followed by a delete of the same item), its CheckItem
 ''' rules and the stale row version check of its procedures.
 ''' </summary>
 Public Class ContiCorrenteTests

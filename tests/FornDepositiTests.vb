@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-''' <summary>The FornDepositi job: a supplier's depots, looked up by supplier and code.</summary>
+''' <summary>FornDepositi: a supplier's depots, looked up by supplier and code.</summary>
 Public Class FornDepositiTests
     Implements IClassFixture(Of StandInFixture)
 
@@ -22,7 +22,7 @@ Public Class FornDepositiTests
     <Fact>
     Public Sub KeepsSupplierDepots()
         Using Depositi As New FornDepositi(_DB.DBParams)
-            Dim Nord = NewDeposito(1, "JOB-N"), Sud = NewDeposito(1, "JOB-S")
+            Dim Nord = NewDeposito(1, "N"), Sud = NewDeposito(1, "S")
             Nord.IDReparti = {"4", "7"}
             Nord.Nota = "rampa 2"
             Depositi.AddItem(Nord)
@@ -30,7 +30,7 @@ Public Class FornDepositiTests
             Assert.True(Nord.ID > 0 AndAlso Sud.ID > Nord.ID)
 
             Dim Read = Depositi.GetItem(Nord.ID)
-            Assert.Equal({"JOB-N", "Deposito JOB-N", "rampa 2"}, {Read.Codice, Read.Descrizione, Read.Nota})
+            Assert.Equal({"N", "Deposito N", "rampa 2"}, {Read.Codice, Read.Descrizione, Read.Nota})
             Assert.Equal(1, Read.IDFornitore)
             Assert.Equal({"4", "7"}, Read.IDReparti)
 
@@ -41,14 +41,14 @@ Public Class FornDepositiTests
             Assert.Throws(Of SqlException)(Sub() Depositi.UpdItem(Nord))
             Assert.Throws(Of SqlException)(Sub() Depositi.DelItem(Nord))
 
-            Assert.Equal(Sud.ID, Depositi.GetItemID(1, "JOB-S", False))
-            Assert.Equal(-1, Depositi.GetItemID(2, "JOB-S", False))
-            Assert.Equal(FornDepositi.CheckItemResult.CodiceNonUnivoco, Depositi.CheckItem(NewDeposito(2, "JOB-S")))
+            Assert.Equal(Sud.ID, Depositi.GetItemID(1, "S", False))
+            Assert.Equal(-1, Depositi.GetItemID(2, "S", False))
+            Assert.Equal(FornDepositi.CheckItemResult.CodiceNonUnivoco, Depositi.CheckItem(NewDeposito(2, "S")))
             Assert.Equal(FornDepositi.CheckItemResult.OK, Depositi.CheckItem(Read))
 
             Depositi.DelItem(Sud)
             Assert.Equal(-1, Depositi.GetItem(Sud.ID).ID)
-            Assert.Equal(-1, Depositi.GetItemID(1, "JOB-S", False))
+            Assert.Equal(-1, Depositi.GetItemID(1, "S", False))
         End Using
     End Sub
 

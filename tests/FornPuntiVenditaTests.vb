@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-''' <summary>The FornPuntiVendita job (a supplier's settings for one store) and the GruppiArticoli job.</summary>
+''' <summary>FornPuntiVendita (a supplier's settings for one store) and GruppiArticoli.</summary>
 Public Class FornPuntiVenditaTests
     Implements IClassFixture(Of StandInFixture)
 

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-''' <summary>The Fornitori job: suppliers, their check rules (codes, VAT number, fiscal code) and lookups.</summary>
+''' <summary>Fornitori: suppliers, their check rules (codes, VAT number, fiscal code) and lookups.</summary>
 Public Class FornitoriTests
     Implements IClassFixture(Of StandInFixture)
 
@@ -23,7 +23,7 @@ Public Class FornitoriTests
     <Fact>
     Public Sub KeepsSuppliers()
         Using Forn As New Fornitori(_DB.DBParams)
-            Dim Acme = NewFornitore("JOB-ACME", "12345678903", "12345678903"), Beta = NewFornitore("JOB-BETA")
+            Dim Acme = NewFornitore("ACME", "12345678903", "12345678903"), Beta = NewFornitore("BETA")
             With Acme
                 .CodPriorita = 3 : .IDSchemaPagForn = 12 : .DataImportAnag = #5/6/2023 10:20:30 AM#
                 .CodTipoFileDoc = CType(1, Base.Enumerati.Fornitore_TipoFileDoc) : .Referente3_IndEMail = "r3@acme.it"
@@ -34,7 +34,7 @@ Public Class FornitoriTests
             Assert.True(Acme.ID > 0 AndAlso Beta.ID > Acme.ID)
 
             Dim Read = Forn.GetItem(Acme.ID)
-            Assert.Equal({"JOB-ACME", "12345678903", "r3@acme.it", "consegne il lunedi"}, {Read.Codice, Read.PartitaIVA, Read.Referente3_IndEMail, Read.Nota})
+            Assert.Equal({"ACME", "12345678903", "r3@acme.it", "consegne il lunedi"}, {Read.Codice, Read.PartitaIVA, Read.Referente3_IndEMail, Read.Nota})
             Assert.Equal(CByte(3), Read.CodPriorita)
             Assert.Equal(CType(1, Base.Enumerati.Fornitore_TipoFileDoc), Read.CodTipoFileDoc)
             Assert.Equal(#5/6/2023 10:20:30 AM#, Read.DataImportAnag)
@@ -48,11 +48,11 @@ Public Class FornitoriTests
             Assert.Throws(Of SqlException)(Sub() Forn.UpdItem(Acme))
             Assert.Throws(Of SqlException)(Sub() Forn.DelItem(Acme))
 
-            Assert.Equal(Base.Enumerati.Fornitore_CheckItemResult.ErrCodeAlreadyExists, Forn.CheckItem(NewFornitore("JOB-BETA"), True, False))
+            Assert.Equal(Base.Enumerati.Fornitore_CheckItemResult.ErrCodeAlreadyExists, Forn.CheckItem(NewFornitore("BETA"), True, False))
             Assert.Equal(Base.Enumerati.Fornitore_CheckItemResult.NoErr, Forn.CheckItem(Read, True, True))
 
-            Assert.Equal(Beta.ID, Forn.GetItemID("JOB-BETA", False))
-            Assert.Equal(-1, Forn.GetItemID("JOB-NONE", False))
+            Assert.Equal(Beta.ID, Forn.GetItemID("BETA", False))
+            Assert.Equal(-1, Forn.GetItemID("NONE", False))
             Assert.Equal(Acme.ID, Forn.GetItemID("12345678903"))
             Assert.Equal(-1, Forn.GetItemID("09876543217"))
             Assert.Equal(12, Forn.GetItemIDSchemaPagForn(Acme.ID))

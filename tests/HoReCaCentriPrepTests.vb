@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' The HoReCaCentriPrep job end to end: preparation centres per store, the look-up that creates
+''' HoReCaCentriPrep end to end: preparation centres per store, the look-up that creates
 ''' a missing one, and the rules of CheckItem.
 ''' </summary>
 Public Class HoReCaCentriPrepTests

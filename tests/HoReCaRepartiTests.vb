@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' The HoReCaReparti job end to end: departments scoped by store, their look-ups that create
+''' HoReCaReparti end to end: departments scoped by store, their look-ups that create
 ''' missing ones, and the rules of CheckItem.
 ''' </summary>
 Public Class HoReCaRepartiTests

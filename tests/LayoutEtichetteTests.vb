@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' The LayoutEtichette job end to end: label layouts by code and type, the default layout of a
+''' LayoutEtichette end to end: label layouts by code and type, the default layout of a
 ''' type, and the rules of CheckItem.
 ''' </summary>
 Public Class LayoutEtichetteTests

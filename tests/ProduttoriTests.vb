@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' The Produttori job end to end, GetItemID with MakeItem, its CheckItem rules and the stale row version
+''' Produttori end to end, GetItemID with MakeItem, its CheckItem rules and the stale row version
 ''' check of its procedures.
 ''' </summary>
 Public Class ProduttoriTests

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' The Provenienze job end to end: origins by code, the look-up that creates a missing one, and
+''' Provenienze end to end: origins by code, the look-up that creates a missing one, and
 ''' the rules of CheckItem.
 ''' </summary>
 Public Class ProvenienzeTests

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-''' <summary>The PuntiVendita job: stores, their view, check rules, lookups and dated setters.</summary>
+''' <summary>PuntiVendita: stores, their view, check rules, lookups and dated setters.</summary>
 Public Class PuntiVenditaTests
     Implements IClassFixture(Of StandInFixture)
 
@@ -28,7 +28,7 @@ Public Class PuntiVenditaTests
     Public Sub KeepsStores()
         Dim IT = AddNazione(_DB, "IT"), FR = AddNazione(_DB, "FR")
         Using PVs As New PuntiVendita(_DB.DBParams)
-            Dim Roma = NewPV("JOB-RM"), Lione = NewPV("JOB-LY")
+            Dim Roma = NewPV("ROMA"), Lione = NewPV("LIONE")
             With Roma
                 .IDClusterPrezzi = 7 : .CapitaleSociale = 10000.5D : .IDNazioneSede = IT : .FatturaPA_IDNazione = FR
                 .CAP = "00100" : .Indirizzo = "Via Roma 1" : .PartitaIVA = "01234567897" : .CodiceFiscale = "RSSMRA80A01H501U"
@@ -44,7 +44,7 @@ Public Class PuntiVenditaTests
             Assert.True(Roma.ID > 0 AndAlso Lione.ID > Roma.ID)
 
             Dim Read = PVs.GetItem(Roma.ID)
-            Assert.Equal({"JOB-RM", "00100", "Via Roma 1", "IT", "FR", "RM"},
+            Assert.Equal({"ROMA", "00100", "Via Roma 1", "IT", "FR", "RM"},
                          {Read.Codice, Read.CAP, Read.Indirizzo, Read.SiglaNazioneSede, Read.FatturaPA_SiglaNazione, Read.DocVendSuffissoResoMerce})
             Assert.Equal(10000.5D, Read.CapitaleSociale)
             Assert.Equal([Shared].DateFunction.WeekDays.Lunedi, Read.CodChiusuraSettimanale)
@@ -58,13 +58,13 @@ Public Class PuntiVenditaTests
             Assert.Throws(Of SqlException)(Sub() PVs.UpdItem(Roma))
             Assert.Throws(Of SqlException)(Sub() PVs.DelItem(Roma))
 
-            Assert.Equal(Base.Enumerati.PuntoVendita_CheckItemResult.CodicePresente, PVs.CheckItem(NewPV("JOB-LY"), False))
+            Assert.Equal(Base.Enumerati.PuntoVendita_CheckItemResult.CodicePresente, PVs.CheckItem(NewPV("LIONE"), False))
             Assert.Equal(Base.Enumerati.PuntoVendita_CheckItemResult.Ok, PVs.CheckItem(Read, False))
 
             Assert.Equal(Roma.ID, PVs.GetItemID("01234567897", "RSSMRA80A01H501U"))
             Assert.Equal(Roma.ID, PVs.GetItemID("01234567897", Nothing))
             Assert.Equal(-1, PVs.GetItemID("01234567897", "BNCNNA85M41F205Q"))
-            Assert.Equal("JOB-LY", PVs.GetItemCode(Lione.ID))
+            Assert.Equal("LIONE", PVs.GetItemCode(Lione.ID))
             Assert.Equal(7, PVs.GetClusterID(Roma.ID))
             Assert.Equal(-1, PVs.GetClusterID(999))
             Assert.Equal("01234567897", PVs.GetPartitaIVA(Roma.ID))

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports R = Sydadex.Anag.RepartiCassa.CheckItemResult
 
-''' <summary>The RepartiCassa job: cash departments, their register code, scale counter, default and tobacco department.</summary>
+''' <summary>RepartiCassa: cash departments, their register code, scale counter, default and tobacco department.</summary>
 Public Class RepartiCassaTests
     Implements IClassFixture(Of StandInFixture)
 

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports R = Sydadex.Anag.RepartiProd.CheckItemResult
 
-''' <summary>The RepartiProd job: production departments of a store.</summary>
+''' <summary>RepartiProd: production departments of a store.</summary>
 Public Class RepartiProdTests
     Implements IClassFixture(Of StandInFixture)
 

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports RP = Sydadex.Anag.RepartiStatPV.CheckItemResult
 Imports RS = Sydadex.Anag.RepartiStatSede.CheckItemResult
 
-''' <summary>The RepartiStatPV and RepartiStatSede jobs: statistical departments of a store and of the head office.</summary>
+''' <summary>RepartiStatPV and RepartiStatSede: statistical departments of a store and of the head office.</summary>
 Public Class RepartiStatTests
     Implements IClassFixture(Of StandInFixture)
 

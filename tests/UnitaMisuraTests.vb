@@ -1,5 +1,5 @@
 ''' <summary>
-''' The UnitaMisura job: units of measure are written by another part of the back office, so the
+''' UnitaMisura: units of measure are written by another part of the back office, so the
 ''' test inserts them with a parameterized command and reads them back through the class.
 ''' </summary>
 Public Class UnitaMisuraTests
